@@ -1,0 +1,55 @@
+Imports System.Configuration
+Imports System.Data.SqlClient
+Imports System.Threading
+
+' The message boxes and the shared database don't allow tests to run side by side.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Friend Module Ayuda
+    ''' <summary>Runs SQL on the main database (the test's own rows), failing on any error.</summary>
+    Sub Sql(ByVal texto As String)
+        Using cnn As New SqlConnection(ConfigurationManager.ConnectionStrings("ABD").ConnectionString)
+            cnn.Open()
+            Using cmd As New SqlCommand(texto, cnn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>Reads a reader's first column, row by row, as text.</summary>
+    Function Filas(ByVal dr As SqlDataReader, Optional ByVal columna As String = Nothing) As List(Of String)
+        Dim lista As New List(Of String)
+        While dr.Read()
+            lista.Add(CStr(If(columna Is Nothing, dr(0), dr(columna))).Trim())
+        End While
+        dr.Close()
+        Return lista
+    End Function
+
+    ''' <summary>
+    ''' Answers the next message box as a user would, from another thread, and gives back its text.
+    ''' </summary>
+    Function Responder(ByVal respuesta As DialogResult) As Func(Of String)
+        Dim texto As String = Nothing
+        Dim hilo As New Thread(
+            Sub()
+                For intento As Integer = 1 To 300
+                    Thread.Sleep(100)
+                    Dim caja As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault()
+                    If caja IsNot Nothing AndAlso caja.Visible Then
+                        caja.Invoke(Sub()
+                                        texto = String.Join(" ", caja.Controls.Cast(Of Control)().Select(Function(c) c.Text)) & " " & caja.Text
+                                        caja.DialogResult = respuesta
+                                    End Sub)
+                        Return
+                    End If
+                Next
+            End Sub)
+        hilo.IsBackground = True
+        hilo.Start()
+        Return Function()
+                   hilo.Join()
+                   Return texto
+               End Function
+    End Function
+End Module
