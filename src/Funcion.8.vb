@@ -511,7 +511,7 @@ Partial Public Class Funcion
             End If
 
             da = New SqlDataAdapter(sql, cnn)
-            cmd.CommandTimeout = 100000000
+            da.SelectCommand.CommandTimeout = 100000000
             da.Fill(dt)
             Return dt
 
