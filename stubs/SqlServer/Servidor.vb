@@ -17,7 +17,7 @@ Module Servidor
         Console.WriteLine("SqlServer stand-in listening on 127.0.0.1:" & args(0))
         Do
             Dim sesion As New Sesion(escucha.AcceptTcpClient(), args(1))
-            Task.Run(AddressOf sesion.Atender)
+            Call New Threading.Thread(AddressOf sesion.Atender).Start()
         Loop
     End Sub
 End Module
@@ -32,6 +32,7 @@ Public Class Sesion
 
     Public Sub New(ByVal cliente As TcpClient, ByVal cadena_postgres As String)
         Me.Cliente = cliente
+        cliente.NoDelay = True
         Flujo = cliente.GetStream()
         CadenaPostgres = cadena_postgres
     End Sub
@@ -97,17 +98,19 @@ Public Class Sesion
 
     Private Sub Enviar(ByVal respuesta As MemoryStream)
         Dim datos() As Byte = respuesta.ToArray()
+        Dim salida As New MemoryStream
         Dim posicion As Integer = 0, paquete As Byte = 1
         Do
             Dim largo As Integer = Math.Min(4088, datos.Length - posicion)
             Dim ultimo As Boolean = posicion + largo >= datos.Length
             Dim cabecera() As Byte = {4, CByte(If(ultimo, 1, 0)), CByte((largo + 8) >> 8), CByte((largo + 8) And 255), 0, 0, paquete, 0}
-            Flujo.Write(cabecera, 0, 8)
-            Flujo.Write(datos, posicion, largo)
+            salida.Write(cabecera, 0, 8)
+            salida.Write(datos, posicion, largo)
             posicion += largo
             paquete = CByte((paquete + 1) And 255)
             If ultimo Then Exit Do
         Loop
+        salida.WriteTo(Flujo)
     End Sub
 
     Private Shared Function SaltarCabeceras(ByVal datos() As Byte) As Integer
