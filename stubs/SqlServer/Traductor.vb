@@ -17,18 +17,25 @@ Public Module Traductor
         End Function
     End Class
 
+    ' A variable's value: the pieces it was SET to, read with the variables known then.
+    Private Class Valor
+        Public Desde, Hasta As Integer
+        Public Conocidas As Dictionary(Of String, Valor)
+    End Class
+
     ''' <summary>
     ''' Gives the PostgreSQL text for a T-SQL statement. parametros holds {name, value} pairs; usados
     ''' receives, in $n order, the ones the text refers to.
     ''' </summary>
     Public Function Traducir(ByVal sql As String, ByVal parametros As List(Of Object()), ByVal usados As List(Of Object())) As String
         Dim piezas As List(Of Pieza) = Partir(sql)
-        Dim variables As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        ' a variable declared and never SET stands for NULL (Nothing)
+        Dim variables As New Dictionary(Of String, Valor)(StringComparer.OrdinalIgnoreCase)
         Dim inicio As Integer = Siguiente(piezas, 0)
         If inicio < piezas.Count AndAlso piezas(inicio).Es("DECLARE") Then
             Dim i As Integer = inicio + 1
             While i < piezas.Count AndAlso Not (Nivel0(piezas, i) AndAlso piezas(i).Es("SET"))
-                If piezas(i).Tipo = "V"c Then variables(piezas(i).Texto) = "NULL"
+                If piezas(i).Tipo = "V"c Then variables(piezas(i).Texto) = Nothing
                 i += 1
             End While
             While i < piezas.Count AndAlso piezas(i).Es("SET")
@@ -38,7 +45,7 @@ Public Module Traductor
                 While i < piezas.Count AndAlso Not (Nivel0(piezas, i) AndAlso (piezas(i).Es("SET") OrElse piezas(i).Es("SELECT") OrElse piezas(i).Es("INSERT") OrElse piezas(i).Es("UPDATE") OrElse piezas(i).Es("DELETE")))
                     i += 1
                 End While
-                variables(nombre) = "(" & Escribir(piezas, desde, i, variables, parametros, usados).Trim() & ")"
+                variables(nombre) = New Valor With {.Desde = desde, .Hasta = i, .Conocidas = New Dictionary(Of String, Valor)(variables, StringComparer.OrdinalIgnoreCase)}
             End While
             inicio = i
         End If
@@ -117,7 +124,7 @@ Public Module Traductor
         Return piezas.Count
     End Function
 
-    Private Function Escribir(ByVal piezas As List(Of Pieza), ByVal desde As Integer, ByVal hasta As Integer, ByVal variables As Dictionary(Of String, String), ByVal parametros As List(Of Object()), ByVal usados As List(Of Object())) As String
+    Private Function Escribir(ByVal piezas As List(Of Pieza), ByVal desde As Integer, ByVal hasta As Integer, ByVal variables As Dictionary(Of String, Valor), ByVal parametros As List(Of Object()), ByVal usados As List(Of Object())) As String
         Dim texto As New StringBuilder
         Dim i As Integer = desde
         While i < hasta
@@ -148,7 +155,8 @@ Public Module Traductor
                 Continue While
             End If
             If pieza.Tipo = "V"c AndAlso variables.ContainsKey(pieza.Texto) Then
-                texto.Append(variables(pieza.Texto))
+                Dim valor As Valor = variables(pieza.Texto)
+                texto.Append(If(valor Is Nothing, "NULL", "(" & Escribir(piezas, valor.Desde, valor.Hasta, valor.Conocidas, parametros, usados).Trim() & ")"))
             ElseIf pieza.Tipo = "V"c Then
                 Dim parametro As Object() = parametros.Find(Function(p) String.Equals(CStr(p(0)), pieza.Texto, StringComparison.OrdinalIgnoreCase))
                 If parametro Is Nothing Then
