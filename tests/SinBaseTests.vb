@@ -42,8 +42,8 @@ Public Class SinBaseTests
 
     <Fact>
     Sub RedondeoYMeses()
-        Assert.Equal(3D, f.Ajuste(2.5D, 0))
-        Assert.Equal(3.4D, f.Ajuste(3.45D, 1))
+        Assert.Equal(3D, CDec(f.Ajuste(2.5D, 0)))
+        Assert.Equal(3.4D, CDec(f.Ajuste(3.45D, 1)))
         Assert.Equal("Setiembre", f.textomes(9))
     End Sub
 
