@@ -184,11 +184,13 @@ Public Class Sesion
         Return Ejecutar(CStr(parametros(0)(1)), parametros.Skip(2).ToList())
     End Function
 
+    ' The parameter values src sends: String (NVARCHAR, PLP past 4000 characters; NTEXT for a long
+    ' statement), Long and Integer (INTN), Decimal (NUMERICN).
     Private Shared Function LeerValor(ByVal d() As Byte, ByRef p As Integer) As Object
         Dim tipo As Byte = d(p)
         p += 1
         Select Case tipo
-            Case &HE7, &HEF, &HA7, &HAF
+            Case &HE7
                 Dim maximo As Integer = BitConverter.ToUInt16(d, p)
                 p += 7
                 Dim texto As New MemoryStream
@@ -210,36 +212,21 @@ Public Class Sesion
                     texto.Write(d, p, largo)
                     p += largo
                 End If
-                Return If(tipo = &HE7 OrElse tipo = &HEF, Encoding.Unicode, Encoding.Latin1).GetString(texto.ToArray())
-            Case &H63, &H23
+                Return Encoding.Unicode.GetString(texto.ToArray())
+            Case &H63
                 p += 9
                 Dim largo As Integer = BitConverter.ToInt32(d, p)
-                p += 4
-                If largo < 0 Then Return DBNull.Value
-                p += largo
-                Return If(tipo = &H63, Encoding.Unicode, Encoding.Latin1).GetString(d, p - largo, largo)
-            Case &H26, &H6F, &H68, &H6D
-                p += 1
-                Dim largo As Integer = d(p)
-                p += 1 + largo
+                p += 4 + largo
+                Return Encoding.Unicode.GetString(d, p - largo, largo)
+            Case &H26
+                Dim largo As Integer = d(p + 1)
+                p += 2 + largo
                 If largo = 0 Then Return DBNull.Value
-                Select Case tipo
-                    Case &H68 : Return d(p - 1) <> 0
-                    Case &H6D : Return If(largo = 8, BitConverter.ToDouble(d, p - 8), BitConverter.ToSingle(d, p - 4))
-                    Case &H6F : Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(d, p - 8)).AddTicks(BitConverter.ToUInt32(d, p - 4) * TimeSpan.TicksPerSecond \ 300)
-                    Case Else
-                        Select Case largo
-                            Case 1 : Return d(p - 1)
-                            Case 2 : Return BitConverter.ToInt16(d, p - 2)
-                            Case 4 : Return BitConverter.ToInt32(d, p - 4)
-                            Case Else : Return BitConverter.ToInt64(d, p - 8)
-                        End Select
-                End Select
-            Case &H6C, &H6A
+                Return If(largo = 8, BitConverter.ToInt64(d, p - 8), CLng(BitConverter.ToInt32(d, p - 4)))
+            Case &H6C
                 Dim escala As Integer = d(p + 2)
-                p += 3
-                Dim largo As Integer = d(p)
-                p += 1 + largo
+                Dim largo As Integer = d(p + 3)
+                p += 4 + largo
                 If largo = 0 Then Return DBNull.Value
                 Dim magnitud As New BigInteger(d.Skip(p - largo + 1).Take(largo - 1).Concat({CByte(0)}).ToArray())
                 Dim valor As Decimal = CDec(magnitud) / CDec(BigInteger.Pow(10, escala))
@@ -310,8 +297,6 @@ Public Class Sesion
                     Next
                     w.Write(New Byte() {&H6C, 17, 38, escalas(i)})
                 Case GetType(DateTime), GetType(DateOnly) : w.Write(New Byte() {&H6F, 8})
-                Case GetType(Boolean) : w.Write(New Byte() {&H68, 1})
-                Case GetType(Double), GetType(Single) : w.Write(New Byte() {&H6D, 8})
                 Case GetType(Byte()) : w.Write(New Byte() {&HA5, &H40, &H1F})
                 Case Else
                     tipos(i) = GetType(String)
@@ -340,8 +325,6 @@ Public Class Sesion
                 Select Case tipo
                     Case GetType(Short), GetType(Integer) : w.Write(CByte(4)) : w.Write(Convert.ToInt32(valor))
                     Case GetType(Long) : w.Write(CByte(8)) : w.Write(CLng(valor))
-                    Case GetType(Boolean) : w.Write(CByte(1)) : w.Write(CByte(If(CBool(valor), 1, 0)))
-                    Case GetType(Double), GetType(Single) : w.Write(CByte(8)) : w.Write(Convert.ToDouble(valor))
                     Case GetType(Decimal)
                         Dim numero As Decimal = Math.Round(CDec(valor), escala)
                         Dim magnitud As BigInteger = BigInteger.Abs(New BigInteger(numero * CDec(BigInteger.Pow(10, escala))))
