@@ -26,30 +26,21 @@ Friend Module Ayuda
         Return lista
     End Function
 
-    ''' <summary>
-    ''' Answers the next message box as a user would, from another thread, and gives back its text.
-    ''' </summary>
-    Function Responder(ByVal respuesta As DialogResult) As Func(Of String)
-        Dim texto As String = Nothing
+    ''' <summary>Answers the next message box as a user would, from another thread.</summary>
+    Function Responder(ByVal respuesta As DialogResult) As Thread
         Dim hilo As New Thread(
             Sub()
                 For intento As Integer = 1 To 300
                     Thread.Sleep(100)
-                    Dim caja As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault()
-                    If caja IsNot Nothing AndAlso caja.Visible Then
-                        caja.Invoke(Sub()
-                                        texto = String.Join(" ", caja.Controls.Cast(Of Control)().Select(Function(c) c.Text)) & " " & caja.Text
-                                        caja.DialogResult = respuesta
-                                    End Sub)
+                    Dim caja As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(c) c.Visible)
+                    If caja IsNot Nothing Then
+                        caja.Invoke(Sub() caja.DialogResult = respuesta)
                         Return
                     End If
                 Next
             End Sub)
         hilo.IsBackground = True
         hilo.Start()
-        Return Function()
-                   hilo.Join()
-                   Return texto
-               End Function
+        Return hilo
     End Function
 End Module

@@ -112,7 +112,7 @@ Public Class BusquedaTests
         Dim condicion As String = f.armar_condiciones_informe("1 = 1", "NUMMONEDA", New TextBox With {.Text = "2"}, New TextBox With {.Text = "10"}) & " AND CODEMPRESA ="
         Dim grilla As DataTable = f.CargarBuscadorGrilla("MONEDA", "CODMONEDA", "NUMMONEDA", "DESMONEDA", "1600", 0, condicion, , , , "SIMBOLO")
         Assert.Equal({"1601", "1602"}, Columna(grilla, "CODIGO").OrderBy(Function(c) c))
-        Assert.Equal({"zl", "A"}, Columna(grilla, "CAMPO1").OrderBy(Function(c) c.Length).Reverse())
+        Assert.Equal({"A", "zl"}, Columna(grilla, "CAMPO1").OrderBy(Function(c) c, StringComparer.Ordinal))
         Dim grupos As DataTable = f.CargarBuscadorGrilla("MONEDA", "PRIORIDAD", "COUNT(*)", "MAX(DESMONEDA)", "1600", 0, , "PRIORIDAD", "COUNT(*) > 1")
         Assert.Equal({"Zloty"}, Columna(grupos, "DESCRIPCION"))
 
@@ -171,10 +171,10 @@ Public Class BusquedaTests
         Sql("INSERT INTO COMPRAS (CODCOMPRA, CODEMPRESA, CODPROVEEDOR, FECHACOMPRA) VALUES (2001, 2000, 2003, '07/05/2026')")
         Assert.Equal({"2002"}, Filas(f.BuscarComprobanteVenta(2000, 1)))
         Assert.Equal({"Aquino, Juan"}, Filas(f.BuscarComprobanteVenta(2000, 1), "Descripcion"))
-        Assert.Equal({"2002", "2001"}, Filas(f.BuscarComprobanteVenta(2000, 2, "CODCLIENTE", "CODCLIENTE", "APELLIDO", "NOMBRE", "CLIENTES", "CODEMPRESA"), "Codigo").Select(Function(c) c).Reverse())
+        Assert.Equal({"2001", "2002"}, Filas(f.BuscarComprobanteVenta(2000, 2, "CODCLIENTE", "CODCLIENTE", "APELLIDO", "NOMBRE", "CLIENTES", "CODEMPRESA"), "Codigo"))
         Assert.Equal({#5/1/2026#, #5/3/2026#}, Filas(f.BuscarComprobanteVenta(2000, 3)).Select(Function(d) CDate(d)))
         Assert.Equal({"Cabral, Eva"}, Filas(f.BuscarComprobanteCompra(2000, 1), "Descripcion"))
-        Assert.Equal({"2003", "2002", "2001"}, Filas(f.BuscarComprobanteCompra(2000, 2, "CODPROVEEDOR", "CODPROVEEDOR", "APELLIDO", "NOMBRE", "PROVEEDOR", "CODEMPRESA"), "Codigo").Select(Function(c) c).Reverse())
+        Assert.Equal({"2001", "2002", "2003"}, Filas(f.BuscarComprobanteCompra(2000, 2, "CODPROVEEDOR", "CODPROVEEDOR", "APELLIDO", "NOMBRE", "PROVEEDOR", "CODEMPRESA"), "Codigo"))
         Assert.Equal({#5/7/2026#}, Filas(f.BuscarComprobanteCompra(2000, 3)).Select(Function(d) CDate(d)))
     End Sub
 

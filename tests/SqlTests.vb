@@ -19,7 +19,7 @@ Public Class SqlTests
     Sub InsertarDeshaceTodoSiFallaUnaSentencia()
         Dim caja = Responder(DialogResult.OK)
         Assert.False(f.Insertar("INSERT INTO EMPRESA (CODEMPRESA, NOMFANTASIA) VALUES (1002, 'Once'); INSERT INTO NOEXISTE VALUES (1)"))
-        caja()
+        caja.Join()
         Assert.Equal("0", f.ExecuteScalar("SELECT COUNT(*) FROM EMPRESA WHERE CODEMPRESA = 1002"))
     End Sub
 
@@ -31,12 +31,12 @@ Public Class SqlTests
         File.WriteAllText(script, "INSERT INTO EMPRESA (CODEMPRESA, NOMFANTASIA) VALUES (1101, 'Script')")
         Dim caja = Responder(DialogResult.No)
         Assert.False(f.EjecutarScript())
-        caja()
+        caja.Join()
         Assert.True(File.Exists(script))
         Assert.Equal("0", f.ExecuteScalar("SELECT COUNT(*) FROM EMPRESA WHERE CODEMPRESA = 1101"))
         caja = Responder(DialogResult.Yes)
         Assert.True(f.EjecutarScript())
-        caja()
+        caja.Join()
         Assert.False(File.Exists(script))
         Assert.Equal("1", f.ExecuteScalar("SELECT COUNT(*) FROM EMPRESA WHERE CODEMPRESA = 1101"))
     End Sub
