@@ -52,7 +52,8 @@ Public Class Sesion
                     Case &HE : Enviar(GestorTransacciones(datos))
                 End Select
             Loop
-        Catch ex As IOException
+        Catch ex As Exception
+            Console.WriteLine(ex.Message)
         Finally
             Reiniciar()
             If Pg IsNot Nothing Then Pg.Dispose()
