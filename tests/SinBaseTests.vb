@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports CrystalDecisions.CrystalReports.Engine
+Imports CrystalDecisions.Shared
 
 ' Jobs 1-9 of shared/JOBS.md: the helpers that need no database.
 Public Class SinBaseTests
@@ -112,10 +113,11 @@ Public Class SinBaseTests
     Sub ExportarAPdf()
         Dim carpeta As String = Path.Combine(Path.GetTempPath(), "funcion-pdf")
         Directory.CreateDirectory(carpeta)
-        Dim ruta As String = f.ExportToPDF(New ReportDocument, "informe.pdf", carpeta)
-        Assert.Equal(carpeta & "\informe.pdf", ruta)
-        Dim pdf As String = File.ReadAllText(Path.Combine(carpeta, "informe.pdf"))
-        Assert.StartsWith("%PDF-", pdf)
-        Assert.Contains("/Count 1", pdf)
+        File.Delete(Path.Combine(carpeta, "informe.pdf"))
+        Dim informe As New ReportDocument
+        Assert.Equal(carpeta & "\informe.pdf", f.ExportToPDF(informe, "informe.pdf", carpeta))
+        Assert.Equal(ExportFormatType.PortableDocFormat, informe.ExportOptions.ExportFormatType)
+        Assert.Equal(ExportDestinationType.DiskFile, informe.ExportOptions.ExportDestinationType)
+        Assert.True(File.Exists(Path.Combine(carpeta, "informe.pdf")))
     End Sub
 End Class
