@@ -47,7 +47,9 @@ Public Class Sesion
                 Select Case tipo
                     Case &H12 : Enviar(RespuestaPrelogin())
                     Case &H10 : Enviar(Login(datos))
-                    Case &H1 : Enviar(Ejecutar(Encoding.Unicode.GetString(datos, SaltarCabeceras(datos), datos.Length - SaltarCabeceras(datos)), New List(Of Object())))
+                    Case &H1
+                        Dim inicio As Integer = SaltarCabeceras(datos)
+                        Enviar(Ejecutar(Encoding.Unicode.GetString(datos, inicio, datos.Length - inicio), New List(Of Object())))
                     Case &H3 : Enviar(Rpc(datos))
                     Case &HE : Enviar(GestorTransacciones(datos))
                 End Select
