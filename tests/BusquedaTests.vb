@@ -45,6 +45,7 @@ Public Class BusquedaTests
         Sql("INSERT INTO SISTEMAS (CODSISTEMAS, CODEMPRESA, DESSISTEMAS) VALUES (1301, 1300, 'Ventas 1300')")
         Sql("INSERT INTO MODULOS (CODMODULO, CODSISTEMAS, CODEMPRESA) VALUES (1301, 1301, 1300)")
         Assert.True(f.SistemasExiste("Ventas 13%", 1300))
+        Assert.True(f.SistemasExiste("Ventas 1300", 1300))
         Assert.True(f.ModulosExiste(1301, 1301, 1300))
     End Sub
 

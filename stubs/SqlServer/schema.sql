@@ -31,7 +31,7 @@ CREATE TABLE ESCALATARJETAS (CODESCALA numeric(9), CODEMPRESA numeric(9),
 -- Users, systems, modules and rights
 CREATE TABLE USUARIO (CODUSUARIO numeric(9), CODEMPRESA numeric(9), DESUSUARIO char(30), PASSUSUARIO char(30), NIVELCUENTA numeric(2),
   CONTRASEÑA bytea, CADUCA numeric(1), FECHACADUCIDAD datetime, HABILITADO numeric(1));
-CREATE TABLE SISTEMAS (CODSISTEMAS numeric(9) PRIMARY KEY, CODUSUARIO numeric(9), CODEMPRESA numeric(9), NUMSISTEMAS char(10), DESSISTEMAS char(60), FECGRA datetime, FECHAACTUALIZACION datetime);
+CREATE TABLE SISTEMAS (CODSISTEMAS numeric(9) PRIMARY KEY, CODUSUARIO numeric(9), CODEMPRESA numeric(9), NUMSISTEMAS char(10), DESSISTEMAS varchar(60), FECGRA datetime, FECHAACTUALIZACION datetime);
 CREATE TABLE MODULOS (CODMODULO numeric(9), CODSISTEMAS numeric(9), CODEMPRESA numeric(9), DESMODULO char(40), USUARIO numeric(9), FECGRA datetime,
   "select" numeric(1) DEFAULT 0, "insert" numeric(1) DEFAULT 0, "update" numeric(1) DEFAULT 0, "delete" numeric(1) DEFAULT 0, "print" numeric(1) DEFAULT 0,
   VENCIDAS numeric(1) DEFAULT 0, LIMITECREDITO numeric(1) DEFAULT 0, "desc" numeric(1) DEFAULT 0, ANULAR numeric(1) DEFAULT 0);
