@@ -474,6 +474,7 @@ Partial Public Class Funcion
     End Function
 
     Public Function CargarBuscadorGrilla_Dig(ByVal nombre_tabla As String, ByVal nombre_codigo As String, ByVal nombre_numcodigo As String, ByVal nombre_descripcion As String, ByVal EmpCodigo As String, ByVal Orden As Integer, Optional ByVal sentencia_where As String = "", Optional ByVal groupby As String = "", Optional ByVal having As String = "", Optional ByVal ordenby As String = "", Optional ByVal Campo1 As String = "", Optional ByVal Campo2 As String = "", Optional ByVal Campo3 As String = "", Optional ByVal Campo4 As String = "") As DataTable
+        dt = New DataTable("dtResultado")
         Try
             dt.Rows.Clear()
             ser = New BD.ABD()

@@ -115,16 +115,17 @@ Public Class BusquedaTests
         Assert.Equal({"1601", "1602"}, Columna(grilla, "CODIGO").OrderBy(Function(c) c))
         Assert.Equal({"A", "zl"}, Columna(grilla, "CAMPO1").OrderBy(Function(c) c, StringComparer.Ordinal))
         Dim grupos As DataTable = f.CargarBuscadorGrilla("MONEDA", "PRIORIDAD", "COUNT(*)", "MAX(DESMONEDA)", "1600", 0, , "PRIORIDAD", "COUNT(*) > 1")
+
+        ' the _Dig grid on the same Funcion, right after a grid of counts: both keep their own rows
+        Sql("INSERT INTO TIPOCOMPROBANTE VALUES (1601, 'FC', 'Factura contado')")
+        Sql("INSERT INTO VENTAS (CODVENTA, CODEMPRESA, CODCOMPROBANTE, NUMVENTA) VALUES (1601, 1600, 1601, '001-0001')")
+        Dim dig As DataTable = f.CargarBuscadorGrilla_Dig("VENTAS V, TIPOCOMPROBANTE TC", "V.CODVENTA", "V.NUMVENTA", "TC.DESCOMPROBANTE", "1600", 0, "V.CODCOMPROBANTE = TC.CODCOMPROBANTE AND V.CODEMPRESA =")
+        Assert.Equal({"001-0001"}, Columna(dig, "NUMCODIGO"))
+        Assert.Equal({"FC"}, Columna(dig, "CAMPO5"))
         Assert.Equal({"Zloty"}, Columna(grupos, "DESCRIPCION"))
 
         Assert.Equal({"Austral", "Marco", "Zloty"}, Columna(f.CargarBuscadorGrillaCOPIA("MONEDA", "CODMONEDA", "NUMMONEDA", "DESMONEDA", "1600", 1), "DESCRIPCION"))
         Assert.Equal({"A", "M", "zl"}, Columna(f.CargarBuscadorGrillaCOPIA("MONEDA", "CODMONEDA", "NUMMONEDA", "DESMONEDA", "1600", 2, , , , , "SIMBOLO"), "CAMPO1"))
-
-        Sql("INSERT INTO TIPOCOMPROBANTE VALUES (1601, 'FC', 'Factura contado')")
-        Sql("INSERT INTO VENTAS (CODVENTA, CODEMPRESA, CODCOMPROBANTE, NUMVENTA) VALUES (1601, 1600, 1601, '001-0001')")
-        Dim dig As DataTable = f.CargarBuscadorGrilla_Dig("VENTAS V, TIPOCOMPROBANTE TC", "V.CODVENTA", "V.NUMVENTA", "TC.DESCOMPROBANTE", "1600", 0, "V.CODCOMPROBANTE = TC.CODCOMPROBANTE AND V.CODEMPRESA =")
-        Assert.Equal({"Factura contado"}, Columna(dig, "DESCRIPCION"))
-        Assert.Equal({"FC"}, Columna(dig, "CAMPO5"))
     End Sub
 
     <Fact>
