@@ -212,6 +212,8 @@ Partial Public Class Funcion
                 Else
                     strnum += k_millon(k)
                 End If
+            ElseIf k = 3 And mill = 4 Then
+                strnum += "MILLONES "
             End If
         Next
         If num <> Int(num) Then

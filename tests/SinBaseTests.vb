@@ -28,6 +28,7 @@ Public Class SinBaseTests
         Assert.Equal("CIEN ", Funcion.Funcion.NumeroaLetras(100D))
         Assert.Equal("DOS MILLONES QUINCE MIL VEINTE Y UNO ", Funcion.Funcion.NumeroaLetras(2015021D))
         Assert.Equal("UN MILLON ", Funcion.Funcion.NumeroaLetras(1000000D))
+        Assert.Equal("CINCO MIL MILLONES DOSCIENTOS CINCUENTA MIL ", Funcion.Funcion.NumeroaLetras(5000250000D))
         Assert.Equal("x", Funcion.Funcion.AllTrim("  x "))
     End Sub
 
