@@ -147,6 +147,7 @@ Partial Public Class Funcion
             'primera operacion.......
             totalCant = totalCant + StockInicial
             totalImpo = totalImpo + (StockInicial * CostoPPALCIERRE)
+            costopro1 = CostoPPALCIERRE
 
             If totalImpo = 0 Then
                 'calculamos costo inicial

@@ -79,9 +79,12 @@ Public Class CifrasTests
         Sql("INSERT INTO AJUSTEDETALLE VALUES (2401, 2401, 4)")
         ' purchase at 130 * 2 / 4 = 65: (10 * 100 + 10 * 65) / 20 = 82.5; the adjustment takes 4 at 82.5
         Assert.Equal(82.5D, f.CostoPromedio(2400, "31/12/2026", 2401, 2))
-        ' a currency with no decimals rounds to 0 places
+        ' a currency with no decimals rounds to 0 places; a sale of 2 on 03/01 leaves at the closing
+        ' cost: (10 * 100 - 2 * 100 + 10 * 65) / 18 = 80.56
         Producto(2402, 0, "100", 0, "130")
-        Assert.Equal(82D, f.CostoPromedio(2400, "31/12/2026", 2402, 2))
+        Sql("INSERT INTO VENTAS (CODVENTA, CODEMPRESA, CODCOMPROBANTE, ESTADO, FECHAVENTA) VALUES (2402, 2400, 2401, 0, '03/01/2026')")
+        Sql("INSERT INTO VENTASDETALLE VALUES (2402, 2402, 2)")
+        Assert.Equal(81D, f.CostoPromedio(2400, "31/12/2026", 2402, 2))
         ' no closing cost: the stock is valued at the first purchase's cost (65), then 65 and 100 come in
         Producto(2403, 2, "NULL", 0, "130 200")
         Assert.Equal(76.66667D, f.CostoPromedio(2400, "31/12/2026", 2403, 2))
