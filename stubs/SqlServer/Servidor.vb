@@ -140,7 +140,7 @@ Public Class Sesion
             cmd.ExecuteNonQuery()
         End Using
         Dim r As New MemoryStream, w As New BinaryWriter(r)
-        w.Write(CByte(&HE3)) : w.Write(CUShort(8)) : w.Write(New Byte() {7, 5, 9, 4, &HD0, 0, &H34, 0})
+        EscribirEnvChange(w, 7, {9, 4, &HD0, 0, &H34}, {})
         Dim programa As String = "SqlServer stand-in"
         w.Write(CByte(&HAD)) : w.Write(CUShort(1 + 4 + 1 + programa.Length * 2 + 4))
         w.Write(New Byte() {1, &H74, 0, 0, 4})
@@ -160,13 +160,11 @@ Public Class Sesion
             Transaccion = Pg.BeginTransaction()
             NumeroTransaccion += 1
             descriptor = BitConverter.GetBytes(NumeroTransaccion)
-            w.Write(CByte(&HE3)) : w.Write(CUShort(11)) : w.Write(CByte(8))
-            w.Write(CByte(8)) : w.Write(descriptor) : w.Write(CByte(0))
+            EscribirEnvChange(w, 8, descriptor, {})
         ElseIf Transaccion IsNot Nothing Then
             If tipo = 7 Then Transaccion.Commit() Else Transaccion.Rollback()
             Transaccion = Nothing
-            w.Write(CByte(&HE3)) : w.Write(CUShort(11)) : w.Write(CByte(If(tipo = 7, 9, 10)))
-            w.Write(CByte(0)) : w.Write(CByte(8)) : w.Write(descriptor)
+            EscribirEnvChange(w, CByte(If(tipo = 7, 9, 10)), {}, descriptor)
         End If
         EscribirDone(w, 0, 0, 0)
         Return r
@@ -344,6 +342,12 @@ Public Class Sesion
 
     Private Shared Sub EscribirDone(ByVal w As BinaryWriter, ByVal estado As Integer, ByVal comando As Integer, ByVal filas As Long)
         w.Write(CByte(&HFD)) : w.Write(CUShort(estado)) : w.Write(CUShort(comando)) : w.Write(filas)
+    End Sub
+
+    ' ENVCHANGE: the type, then the new and the old value, each with its length in one byte.
+    Private Shared Sub EscribirEnvChange(ByVal w As BinaryWriter, ByVal tipo As Byte, ByVal nuevo() As Byte, ByVal viejo() As Byte)
+        w.Write(CByte(&HE3)) : w.Write(CUShort(3 + nuevo.Length + viejo.Length)) : w.Write(tipo)
+        w.Write(CByte(nuevo.Length)) : w.Write(nuevo) : w.Write(CByte(viejo.Length)) : w.Write(viejo)
     End Sub
 
     Private Shared Sub EscribirBVarchar(ByVal w As BinaryWriter, ByVal texto As String)
