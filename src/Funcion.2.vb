@@ -51,9 +51,12 @@ Partial Public Class Funcion
             cmd.Parameters.AddWithValue("@codempresa", cod_empresa)
 
             'definimos la propiedad para la lista de datos
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
 
@@ -101,9 +104,12 @@ Partial Public Class Funcion
             cmd.Parameters.AddWithValue("@codempresa", codigo_empresa)
 
             'definimos la propiedad para la lista de datos
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
 
@@ -651,9 +657,12 @@ ByVal codigo_empresa As String) As Long
             cmd = New SqlClient.SqlCommand(sql, cnn)
 
             'definimos la propiedad para la lista de datos
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
 

@@ -442,8 +442,11 @@ Partial Public Class Funcion
             'creando instancia de commando de sql
             cmd = New SqlClient.SqlCommand(sql, cns)
             'creando instancia del data reader y cargamos la consulta( ejecutamos cmd por ser tipo consulta)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
+        Catch
+            ser.Cerrar(cns)
+            Throw
         Finally
         End Try
 

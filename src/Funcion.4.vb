@@ -27,10 +27,13 @@ Partial Public Class Funcion
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
             'error 01/10/2009 se saco el reader, ver mas info en mail con la subject.... Desplazamiento capturado movimientor venta.....
             Return dr
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
     End Function
@@ -56,10 +59,13 @@ Partial Public Class Funcion
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
             'error 01/10/2009 se saco el reader, ver mas info en mail con la subject.... Desplazamiento capturado movimientor venta.....
             Return dr
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
     End Function
@@ -83,10 +89,13 @@ Partial Public Class Funcion
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
             'error 01/10/2009 se saco el reader, ver mas info en mail con la subject.... Desplazamiento capturado movimientor venta.....
             Return dr
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
     End Function
@@ -277,10 +286,14 @@ Partial Public Class Funcion
 
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As SqlClient.SqlException
+            ser.Cerrar(cnn)
             MsgBox(ex.Message)
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
     End Function

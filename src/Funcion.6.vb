@@ -263,8 +263,11 @@ Partial Public Class Funcion
                 "ORDER BY PRIORIDAD DESC"
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
     End Function
@@ -281,8 +284,11 @@ Partial Public Class Funcion
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
         End Try
     End Function

@@ -461,10 +461,11 @@ Partial Public Class Funcion
 
             cmd.Connection = cnn
             cmd.CommandText = sql
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
         Catch ex As Exception
+            ser.Cerrar(cnn)
             Throw New Exception(ex.ToString)
         End Try
 
@@ -607,11 +608,13 @@ Partial Public Class Funcion
             cmd = New SqlCommand(sql, cnn)
             cmd.Parameters.AddWithValue("@usuario", If(nombre_usuario, ""))
             cmd.Parameters.AddWithValue("@password", If(password, ""))
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
-
         End Try
 
     End Function

@@ -260,11 +260,13 @@ Partial Public Class Funcion
             cmd.Parameters.AddWithValue("@nombre_usuario", If(nombre_usuario, ""))
             cmd.Parameters.AddWithValue("@password", If(password, ""))
             cmd.Parameters.AddWithValue("@codigo_empresa", CStr(codigo_empresa))
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
-
         End Try
 
 
@@ -554,10 +556,12 @@ Partial Public Class Funcion
         End Select
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
-
         End Try
 
     End Function
@@ -574,10 +578,12 @@ Partial Public Class Funcion
         End Select
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
+        Catch
+            ser.Cerrar(cnn)
+            Throw
         Finally
-
         End Try
 
     End Function

@@ -6,14 +6,28 @@ Imports System.Threading
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Friend Module Ayuda
-    ''' <summary>Runs SQL on the main database (the test's own rows), failing on any error.</summary>
-    Sub Sql(ByVal texto As String)
+    ''' <summary>Runs SQL on the main database (the test's own rows), failing on any error; gives its first value.</summary>
+    Function Sql(ByVal texto As String) As Object
         Using cnn As New SqlConnection(ConfigurationManager.ConnectionStrings("ABD").ConnectionString)
             cnn.Open()
             Using cmd As New SqlCommand(texto, cnn)
-                cmd.ExecuteNonQuery()
+                Return cmd.ExecuteScalar()
             End Using
         End Using
+    End Function
+
+    ''' <summary>
+    ''' Makes a call once, then three times more, and fails if those three left connections open: the
+    ''' sessions on the main database (PostgreSQL's, behind the SQL Server stand-in) must not grow.
+    ''' </summary>
+    Sub SinConexionesAbiertas(ByVal llamada As Action)
+        llamada()
+        Dim sesiones As String = "SELECT COUNT(*) FROM pg_stat_activity WHERE datname = current_database()"
+        Dim antes As Long = CLng(Sql(sesiones))
+        For vez As Integer = 1 To 3
+            llamada()
+        Next
+        Assert.InRange(CLng(Sql(sesiones)), 0, antes)
     End Sub
 
     ''' <summary>Reads a reader's first column, row by row, as text.</summary>

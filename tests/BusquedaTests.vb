@@ -101,6 +101,19 @@ Public Class BusquedaTests
         Assert.Equal({"1501", "1502"}, Filas(f.ConBuscar("CODTIPOCLIENTE", "DESTIPOCLIENTE", "TIPOCLIENTE", 0)))
         Assert.Equal({"1502", "1501"}, Filas(f.ConBuscar("CODTIPOCLIENTE", "DESTIPOCLIENTE", "TIPOCLIENTE", 1)))
         Assert.Equal({"Mayorista", "Particular"}, Filas(f.lista_TipoCliente(1500), "TIPOCLIENTE"))
+
+        ' closing a list closes its connection, and so does an error
+        SinConexionesAbiertas(
+            Sub()
+                Filas(f.Buscar("CODMONEDA", "NUMMONEDA", "DESMONEDA", "MONEDA", "1500"))
+                Filas(f.BuscarCuenta("1500", 1))
+                Filas(f.Buscar_Tabla("CODMONEDA", "NUMMONEDA", "DESMONEDA", "MONEDA", "CODEMPRESA =", 1500))
+                Filas(f.Buscar_Where("CODMONEDA", "NUMMONEDA", "DESMONEDA", "MONEDA", "", 1500))
+                Assert.Throws(Of InvalidOperationException)(Function() f.Buscar_Where("CODMONEDA", "NUMMONEDA", "DESMONEDA", "MONEDA", "", 1500, 2))
+                Filas(f.lista_moneda(1500))
+                Filas(f.ConBuscar("CODTIPOCLIENTE", "DESTIPOCLIENTE", "TIPOCLIENTE"))
+                Filas(f.lista_TipoCliente(1500))
+            End Sub)
     End Sub
 
     <Fact>
@@ -178,6 +191,14 @@ Public Class BusquedaTests
         Assert.Equal({"Cabral, Eva"}, Filas(f.BuscarComprobanteCompra(2000, 1), "Descripcion"))
         Assert.Equal({"2001", "2002", "2003"}, Filas(f.BuscarComprobanteCompra(2000, 2, "CODPROVEEDOR", "CODPROVEEDOR", "APELLIDO", "NOMBRE", "PROVEEDOR", "CODEMPRESA"), "Codigo"))
         Assert.Equal({#5/7/2026#}, Filas(f.BuscarComprobanteCompra(2000, 3)).Select(Function(d) CDate(d)))
+        SinConexionesAbiertas(
+            Sub()
+                Filas(f.BuscarMovimiento(2000, 1))
+                Filas(f.BuscarMovimientoCompra(2000, 1))
+                Filas(f.BuscarMovimientoVenta(2000, 1))
+                Filas(f.BuscarComprobanteVenta(2000, 1))
+                Filas(f.BuscarComprobanteCompra(2000, 1))
+            End Sub)
     End Sub
 
     <Fact>

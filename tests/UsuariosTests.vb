@@ -22,6 +22,11 @@ Public Class UsuariosTests
         Assert.True(dr.Read())
         Assert.Equal("1|01/01/1900 0:00:00|0", String.Join("|", dr("caduca"), dr("fechacaducidad"), dr("habilitado")))
         dr.Close()
+        SinConexionesAbiertas(
+            Sub()
+                Filas(f.usuario("ana", "clave", 2800))
+                Filas(f.usuarioEncry("ana", "secreta", 2800))
+            End Sub)
     End Sub
 
     <Fact>
@@ -50,6 +55,7 @@ Public Class UsuariosTests
         Assert.True(dr.Read())
         Assert.Equal("S30|Stock 30|05/06/2026 0:00:00|05/06/2026 14:30:00", String.Join("|", dr("NUMSISTEMAS"), dr("DESSISTEMAS"), dr("FECHA"), dr("HORA")))
         dr.Close()
+        SinConexionesAbiertas(Sub() Filas(f.FechaSistema(sistema, 3000)))
     End Sub
 
     Private Shared Function Botones(ByVal cantidad As Integer) As Button()
