@@ -150,8 +150,11 @@ Partial Public Class Funcion
         sql = "select rtrim(numsucursal) + ' ' + rtrim(dessucursal) as Nombre, codsucursal as Codigo from sucursal where codempresa = '" & empresa & "'AND CODSUCURSALPERTENECE IS NULL ORDER BY NUMSUCURSAL"
         da = New SqlClient.SqlDataAdapter(sql, cnn)
         ds = New DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+        End Try
         Return ds
     End Function
 
@@ -183,8 +186,11 @@ Partial Public Class Funcion
         Nombre_Campo_Prioridad & " = 1"
         da = New SqlClient.SqlDataAdapter(sql, cnn)
         ds = New DataSet
-        da.Fill(ds)
-        cnn.Close()
+        Try
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
 
     End Function
@@ -239,6 +245,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -325,9 +332,12 @@ Partial Public Class Funcion
         da = New SqlClient.SqlDataAdapter(sql, cnn)
         da.SelectCommand.Parameters.AddWithValue("@valor", If(variable_buscada, ""))
         ds = New DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+            ser.Cerrar(cnn)
+        End Try
         Return ds
     End Function
 
@@ -369,6 +379,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -416,6 +427,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -453,6 +465,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -492,6 +505,7 @@ ByVal codigo_empresa As String) As Long
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -508,9 +522,12 @@ ByVal codigo_empresa As String) As Long
         sql = "SELECT  CODMONEDA, CODUSUARIO, CODEMPRESA, rtrim(NUMMONEDA) as NUMMONEDA, rtrim(DESMONEDA) as DESMONEDA, FECGRA, PRIORIDAD, rtrim(SIMBOLO) as SIMBOLO FROM MONEDA WHERE codempresa = " & codigo_empresa & " AND prioridad = 1"
         da = New SqlClient.SqlDataAdapter(sql, cnn)
         ds = New DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+            ser.Cerrar(cnn)
+        End Try
         Return ds
     End Function
     Public Function Moneda_Cotizacion(ByVal codigo_empresa As Long, _
@@ -551,9 +568,12 @@ ByVal codigo_empresa As String) As Long
         da = New SqlClient.SqlDataAdapter(sql, cnn)
         da.SelectCommand.Parameters.AddWithValue("@fechaconsulta", If(fecha, ""))
         ds = New DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+            ser.Cerrar(cnn)
+        End Try
         Return ds
     End Function
 
@@ -609,6 +629,7 @@ ByVal codigo_empresa As String) As Long
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
+            ser.Cerrar(cnn)
         End Try
         Return 0
 
@@ -710,6 +731,7 @@ ByVal codigo_empresa As String) As Long
             End Try
 
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 

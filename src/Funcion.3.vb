@@ -91,6 +91,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -225,6 +226,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -254,6 +256,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -387,6 +390,7 @@ Partial Public Class Funcion
         Catch ex As Exception
             MsgBox(ex.Message)
         Finally
+            ser.Cerrar(cnn)
         End Try
 
         Return precio_dec

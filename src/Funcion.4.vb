@@ -164,6 +164,8 @@ Partial Public Class Funcion
             End Try
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            ser.Cerrar(cnn)
         End Try
         Return precio_venta
     End Function
@@ -205,6 +207,7 @@ Partial Public Class Funcion
          "WHERE PS.CODSUCURSAL = S.CODSUCURSAL AND  P.CODPRODUCTO = PS.CODPRODUCTO AND " &
          "S.NUMSUCURSAL BETWEEN @DESSUCURSAL AND @HASSUCURSAL AND P.CODIGOBARRA BETWEEN @DESPRODUCTO AND @HASPRODUCTO order by s.numsucursal, p.codigobarra"
 
+        dr = Nothing
         Try
             cmd = New SqlCommand(sql, cnn)
             cmd.Parameters.AddWithValue("@P_HASTA", If(HastaFecha, ""))
@@ -227,7 +230,7 @@ Partial Public Class Funcion
         Catch ex As Exception
             Return 0
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             cnn.Close()
             ser.Cerrar(cnn)
         End Try
@@ -255,6 +258,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
     Public Function Buscar_Where(ByVal nombre_campo_codigo As String, ByVal nombre_campo_numcodigo As String, ByVal nombre_campo_descripcion As String, ByVal nombre_tabla As String, ByVal sentencia_where As String, ByVal codigo_empresa As Long, Optional ByVal Orden As Integer = 0) As SqlDataReader

@@ -334,6 +334,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 #End Region
@@ -452,6 +453,7 @@ Partial Public Class Funcion
         cnn = ser.Abrir
         sql = ""
         sql = "SELECT DECIMALES AS DECIMALES FROM CONFIGURACION C INNER JOIN MONEDA M ON C.MONEDA1 = M.CODMONEDA WHERE C.CODEMPRESA = " & Codigo_Empresa & ""
+        dr = Nothing
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
             dr = cmd.ExecuteReader
@@ -464,7 +466,7 @@ Partial Public Class Funcion
 
         Catch ex As Exception
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(cnn)
 
         End Try

@@ -393,6 +393,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
+            ser.Cerrar(cnn)
         End Try
         TraeImporte = importe_retorno
     End Function
@@ -444,6 +445,8 @@ Partial Public Class Funcion
             da.Fill(ds)
             Sueldo = ds
         Catch ex As Exception
+        Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 End Class

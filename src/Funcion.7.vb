@@ -70,6 +70,7 @@ Partial Public Class Funcion
 
         Finally
             dt.Dispose()
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -391,7 +392,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -506,7 +507,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -542,7 +543,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -583,7 +584,7 @@ Partial Public Class Funcion
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
         Return 0
@@ -649,7 +650,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
 

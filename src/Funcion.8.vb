@@ -209,6 +209,7 @@ Partial Public Class Funcion
             MsgBox(ex.ToString)
         Finally
             dt.Dispose()
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -239,6 +240,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -272,6 +274,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -305,6 +308,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -342,7 +346,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -469,6 +473,8 @@ Partial Public Class Funcion
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+        Finally
+            ser.Cerrar(cnn)
         End Try
         Return 0
     End Function
@@ -518,6 +524,8 @@ Partial Public Class Funcion
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+        Finally
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -546,7 +554,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
 

@@ -121,7 +121,7 @@ Partial Public Class Funcion
             MsgBox(ex.ToString)
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
         Return 0
 
@@ -148,7 +148,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -171,7 +171,6 @@ Partial Public Class Funcion
         Dim resultado As Long
         resultado = 1
         ser = New BD.ABD
-        cnn = ser.Abrir
         sql = ""
         sql = "SELECT MAX(" & nombre_campo & ")" & " AS maximo FROM " & nombre_tabla & ""
         Try
@@ -294,7 +293,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -324,7 +323,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
 
@@ -355,7 +354,7 @@ Partial Public Class Funcion
 
             End Try
         Finally
-
+            ser.Cerrar(cnn)
         End Try
     End Function
     Public Function Cantidad_De_Registros_Sin_Empresa(ByVal Campo_a_Buscar_Cantidad As String) As String
@@ -382,7 +381,7 @@ Partial Public Class Funcion
             End Try
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -408,7 +407,7 @@ Partial Public Class Funcion
                 ser.Cerrar(cnn)
             End Try
         Finally
-
+            ser.Cerrar(cnn)
         End Try
     End Function
 #Region "Funciones Especiales"

@@ -18,6 +18,7 @@ Public Class BusquedaTests
         Using cnn As SqlConnection = New Funcion.BD.ABD().Abrir()
             Assert.Equal(1206, f.MaximoMas1("CODRANGO", "RANGOSACTIVOS WHERE CODEMPRESA = 1200", cnn))
             Assert.Equal(1, f.MaximoMas1("CODRANGO", "RANGOSACTIVOS WHERE CODEMPRESA = 1299", cnn))
+            SinConexionesAbiertas(Sub() f.MaximoMas1("CODRANGO", "RANGOSACTIVOS", cnn))
         End Using
         Assert.Equal("9", f.UltimoAsiento("CODASIENTO", "CONCOMPRAS", "1200"))
         Assert.Equal("0", f.UltimoAsiento("CODASIENTO", "CONCOMPRAS", "1299"))
@@ -139,6 +140,12 @@ Public Class BusquedaTests
 
         Assert.Equal({"Austral", "Marco", "Zloty"}, Columna(f.CargarBuscadorGrillaCOPIA("MONEDA", "CODMONEDA", "NUMMONEDA", "DESMONEDA", "1600", 1), "DESCRIPCION"))
         Assert.Equal({"A", "M", "zl"}, Columna(f.CargarBuscadorGrillaCOPIA("MONEDA", "CODMONEDA", "NUMMONEDA", "DESMONEDA", "1600", 2, , , , , "SIMBOLO"), "CAMPO1"))
+        SinConexionesAbiertas(
+            Sub()
+                f.CargarBuscadorGrilla("MONEDA", "CODMONEDA", "NUMMONEDA", "DESMONEDA", "1600", 0)
+                f.CargarBuscadorGrillaCOPIA("MONEDA", "CODMONEDA", "NUMMONEDA", "DESMONEDA", "1600", 0)
+                f.CargarBuscadorGrilla_Dig("VENTAS V, TIPOCOMPROBANTE TC", "V.CODVENTA", "V.NUMVENTA", "TC.DESCOMPROBANTE", "1600", 0, "V.CODCOMPROBANTE = TC.CODCOMPROBANTE AND V.CODEMPRESA =")
+            End Sub)
     End Sub
 
     <Fact>

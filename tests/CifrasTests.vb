@@ -53,6 +53,8 @@ Public Class CifrasTests
         Assert.Equal(21D, f.StockActual(2300, "001", "002", "30/11/2026", "7842301"))
         ' up to the day of the second sale: 10 + 5 - 3 - 2
         Assert.Equal(10D, f.StockActual(2300, "001", "001", "16/03/2026", "7842301"))
+        ' a date the server can't read gives 0, and leaves no connection open
+        SinConexionesAbiertas(Sub() Assert.Equal(0D, New Funcion.Funcion().StockActual(2300, "001", "001", "31/02/2026", "7842301")))
     End Sub
 
     ' A product with 10 units in stock at the start of the year in its own currency (rate 4 from
