@@ -84,7 +84,7 @@ Public Class CifrasTests
         ' a currency with no decimals rounds to 0 places; a sale of 2 on 03/01 leaves at the closing
         ' cost: (10 * 100 - 2 * 100 + 10 * 65) / 18 = 80.56
         Producto(2402, 0, "100", 0, "130")
-        Sql("INSERT INTO VENTAS (CODVENTA, CODEMPRESA, CODCOMPROBANTE, ESTADO, FECHAVENTA) VALUES (2402, 2400, 2401, 0, '03/01/2026')")
+        Sql("INSERT INTO VENTAS (CODVENTA, CODEMPRESA, CODSUCURSAL, CODCOMPROBANTE, ESTADO, FECHAVENTA) VALUES (2402, 2400, 2401, 2401, 0, '03/01/2026')")
         Sql("INSERT INTO VENTASDETALLE VALUES (2402, 2402, 2)")
         Assert.Equal(81D, f.CostoPromedio(2400, "31/12/2026", 2402, 2))
         ' no closing cost: the stock is valued at the first purchase's cost (65), then 65 and 100 come in
@@ -95,6 +95,19 @@ Public Class CifrasTests
         Assert.Equal(55D, f.CostoPromedio(2400, "31/12/2026", 2404, 2))
         ' purchases after the date asked are left out
         Assert.Equal(100D, f.CostoPromedio(2400, "04/01/2026", 2402, 2))
+        ' a product kept in a second branch too, sold on 07/01 after its purchase: each movement counts
+        ' once, in date order: (10 * 100 + 10 * 65) / 20 = 82.5, and the sale of 2 leaves it there
+        Producto(2405, 2, "100", 0, "130")
+        Sql("INSERT INTO SUCURSAL (CODSUCURSAL, CODEMPRESA) VALUES (2402, 2400)")
+        Sql("INSERT INTO PRODUCTOSUCURSAL (CODSUCURSAL, CODPRODUCTO, STOCKINICIAL, ULTIMOINVENTARIO, COSTOPPALCIERRE) VALUES (2402, 2405, 10, '01/01/2026', 100)")
+        Sql("INSERT INTO VENTAS (CODVENTA, CODEMPRESA, CODSUCURSAL, CODCOMPROBANTE, ESTADO, FECHAVENTA) VALUES (2405, 2400, 2401, 2401, 0, '07/01/2026')")
+        Sql("INSERT INTO VENTASDETALLE VALUES (2405, 2405, 2)")
+        Assert.Equal(82.5D, f.CostoPromedio(2400, "31/12/2026", 2405, 2))
+        ' no rate of the product's currency on the purchase date: the purchase costs 130 * 2 / 1 = 260,
+        ' (10 * 100 + 10 * 260) / 20 = 180
+        Producto(2406, 2, "100", 0, "130")
+        Sql("DELETE FROM COTIZACION WHERE CODMONEDA = 2406")
+        Assert.Equal(180D, f.CostoPromedio(2400, "31/12/2026", 2406, 2))
     End Sub
 
     <Fact>
