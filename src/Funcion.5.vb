@@ -52,40 +52,43 @@ Partial Public Class Funcion
         cmd = cnn.CreateCommand
         cmd.Connection = cnn
         Try
-            sql = "SELECT M.CODMODULO, S.CODSISTEMAS, MU.CODUSUARIO, (MU.[SELECT])AS S, (MU.[INSERT])AS I , (MU.[UPDATE])AS U, (MU.[DELETE]) AS D, (MU.[PRINT])AS P, (MU.VENCIDAS)AS V, (MU.LIMITECREDITO)AS L, (MU.[DESC])AS D,(MU.ANULAR)AS A FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU WHERE S.NUMSISTEMAS = @NumSistemas AND MU.CODUSUARIO = " & Codigo_De_Usuario & " AND M.DESMODULO = @DesModulo AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS "
+            sql = "SELECT M.CODMODULO, S.CODSISTEMAS, MU.CODUSUARIO, (MU.[SELECT])AS S, (MU.[INSERT])AS I , (MU.[UPDATE])AS U, (MU.[DELETE]) AS D, (MU.[PRINT])AS P, (MU.VENCIDAS)AS V, (MU.LIMITECREDITO)AS L, (MU.[DESC])AS D,(MU.ANULAR)AS A FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU WHERE S.NUMSISTEMAS = @NumSistemas AND MU.CODUSUARIO = " & Codigo_De_Usuario & " AND M.DESMODULO = @DesModulo AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS AND MU.CODEMPRESA = @CodEmpresa "
             cmd.CommandText = sql
             cmd.Parameters.AddWithValue("@NumSistemas", If(Num_De_Sistemas, ""))
             cmd.Parameters.AddWithValue("@DesModulo", If(Descripcion_De_Modulo, ""))
+            cmd.Parameters.AddWithValue("@CodEmpresa", Codigo_De_Empresa)
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("Error" & vbCrLf & ex.Message)
+            ser.Cerrar(cnn)
+            Throw
         End Try
 
         dr = cmd.ExecuteReader
 
-        select_permiso = 0
-        insert_permiso = 0
-        update_permiso = 0
-        delete_permiso = 0
-        print_permiso = 0
-        vencidos_permiso = 0
-        limcredito_permiso = 0
-        desc_permiso = 0
-        anular = 0
-
-        While dr.Read
-            select_permiso = dr.Item("S")
-            insert_permiso = dr.Item("I")
-            update_permiso = dr.Item("U")
-            delete_permiso = dr.Item("D")
-            print_permiso = dr.Item("P")
-            vencidos_permiso = dr.Item("V")
-            limcredito_permiso = dr.Item("L")
-            desc_permiso = dr.Item("D")
-            anular = dr.Item("A")
-        End While
-
         Try
+            select_permiso = 0
+            insert_permiso = 0
+            update_permiso = 0
+            delete_permiso = 0
+            print_permiso = 0
+            vencidos_permiso = 0
+            limcredito_permiso = 0
+            desc_permiso = 0
+            anular = 0
+
+            While dr.Read
+                select_permiso = dr.Item("S")
+                insert_permiso = dr.Item("I")
+                update_permiso = dr.Item("U")
+                delete_permiso = dr.Item("D")
+                print_permiso = dr.Item("P")
+                vencidos_permiso = dr.Item("V")
+                limcredito_permiso = dr.Item("L")
+                desc_permiso = dr.Item("D")
+                anular = dr.Item("A")
+            End While
+
             If select_permiso = 0 Then
                 BotonPrimero.Visible = False
                 BotonAnterior.Visible = False
@@ -151,40 +154,42 @@ Partial Public Class Funcion
         cmd = cnn.CreateCommand
         cmd.Connection = cnn
         Try
-            sql = "SELECT M.CODMODULO, S.CODSISTEMAS, MU.CODUSUARIO, (MU.[SELECT])AS S, (MU.[INSERT])AS I , (MU.[UPDATE])AS U, (MU.[DELETE]) AS D, (MU.[PRINT])AS P, (MU.VENCIDAS)AS V, (MU.LIMITECREDITO)AS L, (MU.[DESC])AS D,(MU.ANULAR)AS A FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU WHERE S.NUMSISTEMAS = @NumSistemas AND MU.CODUSUARIO = " & Codigo_De_Usuario & " AND M.DESMODULO = @DesModulo AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS "
+            sql = "SELECT M.CODMODULO, S.CODSISTEMAS, MU.CODUSUARIO, (MU.[SELECT])AS S, (MU.[INSERT])AS I , (MU.[UPDATE])AS U, (MU.[DELETE]) AS D, (MU.[PRINT])AS P, (MU.VENCIDAS)AS V, (MU.LIMITECREDITO)AS L, (MU.[DESC])AS D,(MU.ANULAR)AS A FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU WHERE S.NUMSISTEMAS = @NumSistemas AND MU.CODUSUARIO = " & Codigo_De_Usuario & " AND M.DESMODULO = @DesModulo AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS AND MU.CODEMPRESA = @CodEmpresa "
             cmd.CommandText = sql
             cmd.Parameters.AddWithValue("@NumSistemas", If(Num_De_Sistemas, ""))
             cmd.Parameters.AddWithValue("@DesModulo", If(Descripcion_De_Modulo, ""))
+            cmd.Parameters.AddWithValue("@CodEmpresa", Codigo_De_Empresa)
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("Error" & vbCrLf & ex.Message)
+            ser.Cerrar(cnn)
+            Throw
         End Try
 
         dr = cmd.ExecuteReader
 
-        select_permiso = 0
-        insert_permiso = 0
-        update_permiso = 0
-        delete_permiso = 0
-        print_permiso = 0
-        vencidos_permiso = 0
-        limcredito_permiso = 0
-        desc_permiso = 0
-        anular = 0
-
-        While dr.Read
-            select_permiso = dr.Item("S")
-            insert_permiso = dr.Item("I")
-            update_permiso = dr.Item("U")
-            delete_permiso = dr.Item("D")
-            print_permiso = dr.Item("P")
-            vencidos_permiso = dr.Item("V")
-            limcredito_permiso = dr.Item("L")
-            desc_permiso = dr.Item("D")
-            anular = dr.Item("A")
-        End While
-
         Try
+            select_permiso = 0
+            insert_permiso = 0
+            update_permiso = 0
+            delete_permiso = 0
+            print_permiso = 0
+            vencidos_permiso = 0
+            limcredito_permiso = 0
+            desc_permiso = 0
+            anular = 0
+
+            While dr.Read
+                select_permiso = dr.Item("S")
+                insert_permiso = dr.Item("I")
+                update_permiso = dr.Item("U")
+                delete_permiso = dr.Item("D")
+                print_permiso = dr.Item("P")
+                vencidos_permiso = dr.Item("V")
+                limcredito_permiso = dr.Item("L")
+                desc_permiso = dr.Item("D")
+                anular = dr.Item("A")
+            End While
 
             If print_permiso = 0 Then
                 BotonMostrar.Visible = False
@@ -226,40 +231,43 @@ Partial Public Class Funcion
         cmd = cnn.CreateCommand
         cmd.Connection = cnn
         Try
-            sql = "SELECT M.CODMODULO, S.CODSISTEMAS, MU.CODUSUARIO, (MU.[SELECT])AS S, (MU.[INSERT])AS I , (MU.[UPDATE])AS U, (MU.[DELETE]) AS D, (MU.[PRINT])AS P, (MU.VENCIDAS)AS V, (MU.LIMITECREDITO)AS L, (MU.[DESC])AS D,(MU.ANULAR)AS A FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU WHERE S.NUMSISTEMAS = @NumSistemas AND MU.CODUSUARIO = " & Codigo_De_Usuario & " AND M.DESMODULO = @DesModulo AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS "
+            sql = "SELECT M.CODMODULO, S.CODSISTEMAS, MU.CODUSUARIO, (MU.[SELECT])AS S, (MU.[INSERT])AS I , (MU.[UPDATE])AS U, (MU.[DELETE]) AS D, (MU.[PRINT])AS P, (MU.VENCIDAS)AS V, (MU.LIMITECREDITO)AS L, (MU.[DESC])AS D,(MU.ANULAR)AS A FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU WHERE S.NUMSISTEMAS = @NumSistemas AND MU.CODUSUARIO = " & Codigo_De_Usuario & " AND M.DESMODULO = @DesModulo AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS AND MU.CODEMPRESA = @CodEmpresa "
             cmd.CommandText = sql
             cmd.Parameters.AddWithValue("@NumSistemas", If(Num_De_Sistemas, ""))
             cmd.Parameters.AddWithValue("@DesModulo", If(Descripcion_De_Modulo, ""))
+            cmd.Parameters.AddWithValue("@CodEmpresa", Codigo_De_Empresa)
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("Error" & vbCrLf & ex.Message)
+            ser.Cerrar(cnn)
+            Throw
         End Try
 
         dr = cmd.ExecuteReader
 
-        select_permiso = 0
-        insert_permiso = 0
-        update_permiso = 0
-        delete_permiso = 0
-        print_permiso = 0
-        vencidos_permiso = 0
-        limcredito_permiso = 0
-        desc_permiso = 0
-        anular = 0
-
-        While dr.Read
-            select_permiso = dr.Item("S")
-            insert_permiso = dr.Item("I")
-            update_permiso = dr.Item("U")
-            delete_permiso = dr.Item("D")
-            print_permiso = dr.Item("P")
-            vencidos_permiso = dr.Item("V")
-            limcredito_permiso = dr.Item("L")
-            desc_permiso = dr.Item("D")
-            anular = dr.Item("A")
-        End While
-
         Try
+            select_permiso = 0
+            insert_permiso = 0
+            update_permiso = 0
+            delete_permiso = 0
+            print_permiso = 0
+            vencidos_permiso = 0
+            limcredito_permiso = 0
+            desc_permiso = 0
+            anular = 0
+
+            While dr.Read
+                select_permiso = dr.Item("S")
+                insert_permiso = dr.Item("I")
+                update_permiso = dr.Item("U")
+                delete_permiso = dr.Item("D")
+                print_permiso = dr.Item("P")
+                vencidos_permiso = dr.Item("V")
+                limcredito_permiso = dr.Item("L")
+                desc_permiso = dr.Item("D")
+                anular = dr.Item("A")
+            End While
+
             If select_permiso = 0 Then
                 BotonPrimero.Visible = False
                 BotonAnterior.Visible = False
@@ -309,7 +317,7 @@ Partial Public Class Funcion
         sql = "declare @CodUsuario as numeric(18), @CodEmpresa as numeric(18), @CodModulo as CHAR(40) " & _
         "set @CodUsuario = " & CodUsuario & " set @codempresa = " & CodEmpresa & " set @codmodulo  = @pCodModulo " & _
         "select isnull(MU.codmodulo,0) as modulo, (MU.[SELECT]) AS S, (MU.[INSERT]) AS I , (MU.[UPDATE]) AS U," & _
-        " (MU.[DELETE]) AS D, (MU.[PRINT]) AS P, (MU.VENCIDAS) AS V, (MU.LIMITECREDITO) AS L, (MU.[DESC]) AS D,(MU.ANULAR) AS A from MODULOUSUARIO MU, MODULOS M, SISTEMAS S WHERE MU.CODUSUARIO = @CODUSUARIO AND MU.CODMODULO = M.CODMODULO" & _
+        " (MU.[DELETE]) AS D, (MU.[PRINT]) AS P, (MU.VENCIDAS) AS V, (MU.LIMITECREDITO) AS L, (MU.[DESC]) AS DC,(MU.ANULAR) AS A from MODULOUSUARIO MU, MODULOS M, SISTEMAS S WHERE MU.CODUSUARIO = @CODUSUARIO AND MU.CODMODULO = M.CODMODULO" & _
         " AND S.NUMSISTEMAS = @pNumSistema AND M.CODSISTEMAS = S.CODSISTEMAS AND MU.CODEMPRESA = @CODEMPRESA AND M.DESMODULO = @CODMODULO "
 
         Try
@@ -320,7 +328,7 @@ Partial Public Class Funcion
             dr = cmd.ExecuteReader
             Try
                 dr.Read()
-                If dr.Item("S") = 0 And dr.Item("I") = 0 And dr.Item("U") = 0 And dr.Item("D") = 0 And dr.Item("P") = 0 And dr.Item("V") = 0 And dr.Item("L") = 0 And dr.Item("D") = 0 And dr.Item("A") = 0 Then
+                If dr.Item("S") = 0 And dr.Item("I") = 0 And dr.Item("U") = 0 And dr.Item("D") = 0 And dr.Item("P") = 0 And dr.Item("V") = 0 And dr.Item("L") = 0 And dr.Item("DC") = 0 And dr.Item("A") = 0 Then
                     Return 0
                 Else
                     Return dr.Item("modulo")
@@ -357,40 +365,43 @@ Partial Public Class Funcion
         cmd = cnn.CreateCommand
         cmd.Connection = cnn
         Try
-            sql = "SELECT M.CODMODULO, S.CODSISTEMAS, MU.CODUSUARIO, (MU.[SELECT])AS S, (MU.[INSERT])AS I , (MU.[UPDATE])AS U, (MU.[DELETE]) AS D, (MU.[PRINT])AS P, (MU.VENCIDAS)AS V, (MU.LIMITECREDITO)AS L, (MU.[DESC])AS D,(MU.ANULAR)AS A FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU WHERE S.NUMSISTEMAS = @NumSistemas AND MU.CODUSUARIO = " & Codigo_De_Usuario & " AND M.DESMODULO = @DesModulo AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS "
+            sql = "SELECT M.CODMODULO, S.CODSISTEMAS, MU.CODUSUARIO, (MU.[SELECT])AS S, (MU.[INSERT])AS I , (MU.[UPDATE])AS U, (MU.[DELETE]) AS D, (MU.[PRINT])AS P, (MU.VENCIDAS)AS V, (MU.LIMITECREDITO)AS L, (MU.[DESC])AS D,(MU.ANULAR)AS A FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU WHERE S.NUMSISTEMAS = @NumSistemas AND MU.CODUSUARIO = " & Codigo_De_Usuario & " AND M.DESMODULO = @DesModulo AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS AND MU.CODEMPRESA = @CodEmpresa "
             cmd.CommandText = sql
             cmd.Parameters.AddWithValue("@NumSistemas", If(Num_De_Sistemas, ""))
             cmd.Parameters.AddWithValue("@DesModulo", If(Descripcion_De_Modulo, ""))
+            cmd.Parameters.AddWithValue("@CodEmpresa", Codigo_De_Empresa)
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("Error" & vbCrLf & ex.Message)
+            ser.Cerrar(cnn)
+            Throw
         End Try
 
         dr = cmd.ExecuteReader
 
-        select_permiso = 0
-        insert_permiso = 0
-        update_permiso = 0
-        delete_permiso = 0
-        print_permiso = 0
-        vencidos_permiso = 0
-        limcredito_permiso = 0
-        desc_permiso = 0
-        anular = 0
-
-        While dr.Read
-            select_permiso = dr.Item("S")
-            insert_permiso = dr.Item("I")
-            update_permiso = dr.Item("U")
-            delete_permiso = dr.Item("D")
-            print_permiso = dr.Item("P")
-            vencidos_permiso = dr.Item("V")
-            limcredito_permiso = dr.Item("L")
-            desc_permiso = dr.Item("D")
-            anular = dr.Item("A")
-        End While
-
         Try
+            select_permiso = 0
+            insert_permiso = 0
+            update_permiso = 0
+            delete_permiso = 0
+            print_permiso = 0
+            vencidos_permiso = 0
+            limcredito_permiso = 0
+            desc_permiso = 0
+            anular = 0
+
+            While dr.Read
+                select_permiso = dr.Item("S")
+                insert_permiso = dr.Item("I")
+                update_permiso = dr.Item("U")
+                delete_permiso = dr.Item("D")
+                print_permiso = dr.Item("P")
+                vencidos_permiso = dr.Item("V")
+                limcredito_permiso = dr.Item("L")
+                desc_permiso = dr.Item("D")
+                anular = dr.Item("A")
+            End While
+
             If select_permiso = 0 Then
                 BotonPrimero.Visible = False
                 BotonAnterior.Visible = False

@@ -56,42 +56,45 @@ Partial Public Class Funcion
             "(MU.[DESC])AS D,(MU.ANULAR)AS A" &
             " FROM MODULOS M, SISTEMAS S, MODULOUSUARIO MU" &
             " WHERE S.NUMSISTEMAS = @NUMSISTEMAS AND MU.CODUSUARIO = @CODUSUARIO" &
-            " AND M.DESMODULO = @DESMODULO AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS "
+            " AND M.DESMODULO = @DESMODULO AND M.CODMODULO = MU.CODMODULO AND M.CODSISTEMAS = S.CODSISTEMAS AND MU.CODEMPRESA = @CODEMPRESA "
             cmd.Parameters.AddWithValue("@NUMSISTEMAS", If(Num_De_Sistemas, ""))
             cmd.Parameters.AddWithValue("@CODUSUARIO", Codigo_De_Usuario)
             cmd.Parameters.AddWithValue("@DESMODULO", If(Descripcion_De_Modulo, ""))
+            cmd.Parameters.AddWithValue("@CODEMPRESA", Codigo_De_Empresa)
 
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
         Catch es As Exception
             MsgBox("Error" & vbCrLf & es.Message)
+            ser.Cerrar(cnn)
+            Throw
         End Try
 
         ''''PROGRAMA PRINCIPAL
 
         dr = cmd.ExecuteReader()
-        Dr_Select = 0
-        Dr_Insert = 0
-        Dr_Update = 0
-        Dr_Delete = 0
-        Dr_Print = 0
-        Dr_Vencidas = 0
-        Dr_LimiteDeCredito = 0
-        Dr_Desc = 0
-        Dr_Anular = 0
-        While dr.Read
-            Dr_Select = dr.Item("S")
-            Dr_Insert = dr.Item("I")
-            Dr_Update = dr.Item("U")
-            Dr_Delete = dr.Item("D")
-            Dr_Print = dr.Item("P")
-            Dr_Vencidas = dr.Item("V")
-            Dr_LimiteDeCredito = dr.Item("L")
-            Dr_Desc = dr.Item("D")
-            Dr_Anular = dr.Item("A")
-        End While
         Try
+            Dr_Select = 0
+            Dr_Insert = 0
+            Dr_Update = 0
+            Dr_Delete = 0
+            Dr_Print = 0
+            Dr_Vencidas = 0
+            Dr_LimiteDeCredito = 0
+            Dr_Desc = 0
+            Dr_Anular = 0
+            While dr.Read
+                Dr_Select = dr.Item("S")
+                Dr_Insert = dr.Item("I")
+                Dr_Update = dr.Item("U")
+                Dr_Delete = dr.Item("D")
+                Dr_Print = dr.Item("P")
+                Dr_Vencidas = dr.Item("V")
+                Dr_LimiteDeCredito = dr.Item("L")
+                Dr_Desc = dr.Item("D")
+                Dr_Anular = dr.Item("A")
+            End While
             If Dr_Select = False Then
                 BotonPrimero.Visible = False
                 BotonAnterior.Visible = False

@@ -70,7 +70,7 @@ Public Class UsuariosTests
     Sub PermisosSobreLosBotones()
         Sql("INSERT INTO SISTEMAS (CODSISTEMAS, CODEMPRESA, NUMSISTEMAS) VALUES (3101, 3100, 'S31')")
         Sql("INSERT INTO MODULOS (CODMODULO, CODSISTEMAS, CODEMPRESA, DESMODULO) VALUES (3101, 3101, 3100, 'Clientes')")
-        Sql("INSERT INTO MODULOUSUARIO (CODMODULO, CODUSUARIO, CODEMPRESA, [SELECT], [INSERT], [UPDATE], [DELETE], [PRINT], ANULAR) VALUES (3101, 31, 3100, 1, 0, 1, 0, 1, 1), (3101, 33, 3100, 0, 0, 0, 0, 0, 0)")
+        Sql("INSERT INTO MODULOUSUARIO (CODMODULO, CODUSUARIO, CODEMPRESA, [SELECT], [INSERT], [UPDATE], [DELETE], [PRINT], ANULAR) VALUES (3101, 31, 3100, 1, 0, 1, 0, 1, 1), (3101, 33, 3100, 0, 0, 0, 0, 0, 0), (3101, 34, 3199, 1, 1, 1, 1, 1, 1)")
         ' the user's rights: see (first, previous, next, last, search), modify, print, annul
         Dim b = Botones(10)
         Assert.True(f.Otorgarpermisos_sin_reporte("Clientes", "S31", 31, "", "", "", "", b(0), b(1), b(2), b(3), b(4), b(5), b(6), b(7), 3100))
@@ -87,6 +87,14 @@ Public Class UsuariosTests
         ' navigation and search seen; delete (button and picture) and new hidden; modify seen
         Assert.Equal("11111" & "00" & "01", Visibles(b(0), b(1), b(2), b(3), b(5), b(4), p(0), p(1), p(2)))
         Assert.Equal(3101, f.Entrar_OpciondeMenu(31, "Clientes", 3100, "S31"))
+
+        ' user 34's rights are in another company
+        Assert.False(f.Otorgarpermisos_sin_reporte("Clientes", "S31", 34, "", "", "", "", b(0), b(1), b(2), b(3), b(4), b(5), b(6), b(7), 3100))
+        Assert.False(f.Otorgarpermisos_reportes("Clientes", "S31", 34, "", "", "", "", b(8), 3100))
+        Assert.False(f.Otorgarpermisos_sin_AlgunBoton("Clientes", "S31", 34, "", "", "", "", b(0), b(1), b(2), b(3), b(4), b(5), b(6), 3100))
+        Assert.False(f.Otorgarpermisos_sin_reporte_anular("Clientes", "S31", 34, "", "", "", "", b(0), b(1), b(2), b(3), b(4), b(5), b(6), b(7), b(8), 3100))
+        Assert.False(f.Otorgarpermisos_PICTURE("Clientes", "S31", 34, "", "", "", "", b(0), b(1), b(2), b(3), b(4), p(0), b(5), p(1), p(2), 3100))
+        Assert.Equal(0, f.Entrar_OpciondeMenu(34, "Clientes", 3100, "S31"))
     End Sub
 
     <Fact>
