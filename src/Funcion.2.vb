@@ -444,11 +444,14 @@ Partial Public Class Funcion
         sql = ""
 
         sql = "SELECT (" & nombre_campo & ") AS maximo FROM " & nombre_tabla & _
-        " where " & campo_buscado & " between " & variable_ingresada & " "
+        " where " & campo_buscado & " between @desde and @hasta "
+        Dim rango() As String = Split(variable_ingresada, " and ", 2, CompareMethod.Text)
         Try
             'Definimos la propiedad del comando que retornara 
             'el resultado de la consulta
             cmd = New SqlClient.SqlCommand(sql, cnn)
+            cmd.Parameters.AddWithValue("@desde", rango(0).Trim)
+            cmd.Parameters.AddWithValue("@hasta", rango(1).Trim)
 
             'definimos la propiedad para la lista de datos
             dr = cmd.ExecuteReader
