@@ -304,10 +304,11 @@ Partial Public Class Funcion
 
             cmd.Connection = cnn
             cmd.CommandText = sql
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
         Catch ex As Exception
+            ser.Cerrar(cnn)
             Throw New Exception(ex.ToString)
         End Try
     End Function
@@ -330,17 +331,19 @@ Partial Public Class Funcion
             "WHERE C.CODPROVEEDOR = CL.CODPROVEEDOR) > 1   " & _
             "AND  CL.CODPROVEEDOR <>32 " & _
             "AND CL.CODPROVEEDOR = P.CODPROVEEDOR AND CD.AGECOD = P.NUMEROTOL  " & _
-            "AND CD.ESTADO = 1 AND CD.CODSECUENCIA = 0   "
+            "AND CD.ESTADO = 1 AND CD.CODSECUENCIA = 0 AND CL.CODEMPRESA = @CODEMPRESA "
 
 
             ' SOLO PARA EL DIA DE LAS MADRES SE COLOCA EL  PROVEEDOR Y EL CLIENTE EN EL WHERE EJ. CL.CODPROVEEDOR =2
 
             cmd.Connection = cnn
             cmd.CommandText = sql
-            dr = cmd.ExecuteReader
+            cmd.Parameters.AddWithValue("@CODEMPRESA", Empcodigo)
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
         Catch ex As Exception
+            ser.Cerrar(cnn)
             Throw New Exception(ex.ToString)
         End Try
     End Function

@@ -216,8 +216,13 @@ Public Class BusquedaTests
         Assert.Equal({"P1", "P2"}, Filas(f.VerificaDuplicadosProveedores(3300), "NUMPROVEEDOR").OrderBy(Function(p) p))
         Assert.Empty(Filas(f.VerificaDuplicadosProveedores(3399)))
 
-        Sql("INSERT INTO CLIENTES (CODCLIENTE, CODEMPRESA, NUMCLIENTE, APELLIDO, NOMBRE, CODPROVEEDOR) VALUES (3301, 3300, 'C1', 'Ruiz', 'Ana', 3303), (3302, 3300, 'C2', 'Ruiz', 'Eva', 3303), (3303, 3300, 'C3', 'Sosa', 'Leo', 3301)")
-        Dim duplicados = Filas(f.VerificaDuplicadosClientes(3300), "APELLIDO")
-        Assert.Equal({"Ruiz Ana", "Ruiz Eva"}, duplicados.Where(Function(a) a.StartsWith("Ruiz") OrElse a.StartsWith("Sosa")).OrderBy(Function(a) a))
+        Sql("INSERT INTO CLIENTES (CODCLIENTE, CODEMPRESA, NUMCLIENTE, APELLIDO, NOMBRE, CODPROVEEDOR) VALUES (3301, 3300, 'C1', 'Ruiz', 'Ana', 3303), (3302, 3300, 'C2', 'Ruiz', 'Eva', 3303), (3303, 3300, 'C3', 'Sosa', 'Leo', 3301), (3304, 3399, 'C4', 'Ruiz', 'Ivo', 3303)")
+        ' the company's own customers only
+        Assert.Equal({"Ruiz Ana", "Ruiz Eva"}, Filas(f.VerificaDuplicadosClientes(3300), "APELLIDO").OrderBy(Function(a) a))
+        SinConexionesAbiertas(
+            Sub()
+                Filas(f.VerificaDuplicadosProveedores(3300))
+                Filas(f.VerificaDuplicadosClientes(3300))
+            End Sub)
     End Sub
 End Class
