@@ -381,7 +381,6 @@ Partial Public Class Funcion
             cmd = New SqlCommand(sql, cnn)
             Try
                 cmd.ExecuteNonQuery()
-            Catch
             Finally
                 ser.Cerrar(cnn)
 

@@ -8,6 +8,7 @@ Public Class SqlTests
     Sub EjecutarSql()
         Assert.True(f.Insertar("INSERT INTO EMPRESA (CODEMPRESA, NOMFANTASIA) VALUES (1001, 'Diez')"))
         f.ExecuteNonQuery("UPDATE EMPRESA SET NOMFANTASIA = 'Diez SA' WHERE CODEMPRESA = 1001")
+        Assert.Throws(Of SqlClient.SqlException)(Sub() f.ExecuteNonQuery("UPDATE NOEXISTE SET NOMBRE = 'x'"))
         Assert.Equal("Diez SA", f.ExecuteScalar("SELECT RTRIM(NOMFANTASIA) FROM EMPRESA WHERE CODEMPRESA = 1001"))
         ' the second database holds what the main one doesn't
         Assert.Equal("dig", f.ExecuteScalar_Dig("CREATE TABLE PRUEBADIG (VALOR char(10)); INSERT INTO PRUEBADIG VALUES ('dig'); SELECT RTRIM(VALOR) FROM PRUEBADIG"))
