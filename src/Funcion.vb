@@ -208,7 +208,7 @@ Partial Public Class Funcion
             Try
                 dr.Read()
                 resultado = dr.Item("Resultado")
-                esTrue = resultado <> "" Or resultado <> 0
+                esTrue = resultado <> "" And resultado <> 0
                 If esTrue Then
                     Return " Compras"
                 End If
@@ -216,7 +216,7 @@ Partial Public Class Funcion
                 dr.Close()
 
             Finally
-
+                dr.Close()
             End Try
 
             sql = ""
@@ -228,7 +228,7 @@ Partial Public Class Funcion
             Try
                 dr.Read()
                 resultado = dr.Item("Resultado")
-                esTrue = resultado <> "" Or resultado <> 0
+                esTrue = resultado <> "" And resultado <> 0
                 If esTrue Then
                     Return " Ventas"
                 End If
