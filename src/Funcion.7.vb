@@ -58,6 +58,9 @@ Partial Public Class Funcion
             If having.Trim <> "" Then
                 sql = sql + " HAVING " + having
             End If
+            If ordenby.Trim <> "" Then
+                sql = sql + " ORDER BY " + ordenby
+            End If
 
 
             da = New SqlDataAdapter(sql, cnn)

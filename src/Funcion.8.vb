@@ -518,6 +518,9 @@ Partial Public Class Funcion
             If Not having.Trim = "" Then
                 sql = sql & " HAVING " & having
             End If
+            If Not ordenby.Trim = "" Then
+                sql = sql & " ORDER BY " & ordenby
+            End If
 
             da = New SqlDataAdapter(sql, cnn)
             da.SelectCommand.CommandTimeout = 100000000
