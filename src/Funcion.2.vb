@@ -286,10 +286,11 @@ Partial Public Class Funcion
 
             sql = "UPDATE " & nombre_tabla & " SET " & nombre_campo_usuario & " = " & _
             codigo_usuario & ", " & nombre_campo_fecha_de_grabacion & " = '" & _
-            CStr(strFecha) & "', " & nombre_campo_prioridad & " = 0 WHERE " & _
+            CStr(strFecha) & "', " & nombre_campo_prioridad & " = @prioridad WHERE " & _
             nombre_campo_empresa & " = @codempresa "
             cmd = New SqlClient.SqlCommand(sql, cnn)
             cmd.Parameters.AddWithValue("@codempresa", codigo_empresa)
+            cmd.Parameters.AddWithValue("@prioridad", Valor_de_prioridad)
             cmd.ExecuteNonQuery()
 
             Return True
