@@ -279,7 +279,7 @@ Partial Public Class Funcion
         'Objeto para consultar   
 
 
-        b = Date.Parse(Now, formato)
+        b = Now
         strFecha = CStr(b)
         Try
             sql = ""
@@ -541,7 +541,7 @@ ByVal codigo_empresa As String) As Long
         cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir()
         If fecha = "no hay" Then
-            b = Date.Parse(Now, formato)
+            b = Now
             strFecha = CStr(b)
             fecha = strFecha
         End If

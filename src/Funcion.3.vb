@@ -148,7 +148,7 @@ Partial Public Class Funcion
         Dim cmm As SqlClient.SqlCommand
         cmm = cnn.CreateCommand
 
-        b = Date.Parse(Now, formato)
+        b = Now
 
         strFecha = b
 

@@ -27,7 +27,7 @@ Partial Public Class Funcion
 
 
         Dim micomando As SqlCommand = cnn.CreateCommand()
-        b = Date.Parse(CStr(Now), formato)
+        b = Now
         strFecha = b
 
         Dim miTransaccion As SqlTransaction
