@@ -132,6 +132,7 @@ Partial Public Class Funcion
             da.Fill(ds)
         Catch ex As Exception
             MsgBox("No se pudo realizar la Conexión." & vbCrLf & "Verifique el Servidor.", MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, "Acceso")
+            ds = Nothing
         Finally
             ser.Cerrar(cnn)
         End Try

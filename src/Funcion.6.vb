@@ -298,7 +298,7 @@ Partial Public Class Funcion
         Dim relleno As String = "0" 'String a utilizar en relleno
         Dim Srelleno As String = "0000000000" 'Cantidad de Caracteres de relleno.... (Generalmente Codigos)
         If Not textbox_desde.Text.Trim.Length = 0 And Not textbox_hasta.Text.Trim.Length = 0 Then
-            If Microsoft.VisualBasic.Left(Srelleno, Len(Srelleno) - Len(textbox_desde.Text.Trim)) + textbox_desde.Text.Trim > Microsoft.VisualBasic.Left(Srelleno, Len(Srelleno) - Len(textbox_hasta.Text.Trim)) + textbox_hasta.Text.Trim Then
+            If Microsoft.VisualBasic.Left(Srelleno, Math.Max(0, Len(Srelleno) - Len(textbox_desde.Text.Trim))) + textbox_desde.Text.Trim > Microsoft.VisualBasic.Left(Srelleno, Math.Max(0, Len(Srelleno) - Len(textbox_hasta.Text.Trim))) + textbox_hasta.Text.Trim Then
                 textbox_hasta.SelectionStart = 0
                 textbox_hasta.SelectionLength = Len(textbox_hasta.Text)
                 textbox_hasta.Focus()
@@ -399,7 +399,7 @@ Partial Public Class Funcion
     End Function
 
     Function Ajuste(ByVal importe As Decimal, ByVal candecimales As Integer)
-        If importe - Int(importe) = 0.5 Then
+        If importe - Int(importe) = 0.5 And candecimales = 0 Then
             importe = importe + 0.01
         End If
         importe = Math.Round(importe, candecimales)

@@ -280,6 +280,7 @@ Partial Public Class Funcion
             End If
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
             Return False
         Finally
             ser.Cerrar(cnn)
