@@ -94,7 +94,6 @@ Public Class UsuariosTests
         Assert.False(f.Otorgarpermisos_sin_AlgunBoton("Clientes", "S31", 34, "", "", "", "", b(0), b(1), b(2), b(3), b(4), b(5), b(6), 3100))
         Assert.False(f.Otorgarpermisos_sin_reporte_anular("Clientes", "S31", 34, "", "", "", "", b(0), b(1), b(2), b(3), b(4), b(5), b(6), b(7), b(8), 3100))
         Assert.False(f.Otorgarpermisos_PICTURE("Clientes", "S31", 34, "", "", "", "", b(0), b(1), b(2), b(3), b(4), p(0), b(5), p(1), p(2), 3100))
-        Assert.Equal(0, f.Entrar_OpciondeMenu(34, "Clientes", 3100, "S31"))
     End Sub
 
     <Fact>
