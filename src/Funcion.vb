@@ -16,7 +16,6 @@ Partial Public Class Funcion
     Private serDig As New BD.BDDIG
     Dim strFecha As String
 
-    Dim formato As New System.Globalization.CultureInfo("es-PY", True)
     Dim fecha As Date
     Dim bb As Date
 #End Region
@@ -170,7 +169,6 @@ Partial Public Class Funcion
 
         Dim resultado As Long
         resultado = 1
-        ser = New BD.ABD
         sql = ""
         sql = "SELECT MAX(" & nombre_campo & ")" & " AS maximo FROM " & nombre_tabla & ""
         Try
