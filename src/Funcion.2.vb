@@ -452,8 +452,8 @@ Partial Public Class Funcion
             'Definimos la propiedad del comando que retornara 
             'el resultado de la consulta
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            cmd.Parameters.AddWithValue("@desde", rango(0).Trim)
-            cmd.Parameters.AddWithValue("@hasta", rango(1).Trim)
+            cmd.Parameters.AddWithValue("@desde", rango(0).Trim.Trim("'"c))
+            cmd.Parameters.AddWithValue("@hasta", rango(1).Trim.Trim("'"c))
 
             'definimos la propiedad para la lista de datos
             dr = cmd.ExecuteReader

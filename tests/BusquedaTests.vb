@@ -38,6 +38,7 @@ Public Class BusquedaTests
         Assert.Equal(1302, f.Validar_Tabla_Sin_Empresa("CODMONEDA", "MONEDA", "NUMMONEDA", "M1302"))
         Assert.Equal(1301, f.Validar_Tabla_Con_Rangos("CODMONEDA", "MONEDA", "CODMONEDA", "1300 and 1301"))
         Assert.Equal(1301, f.Validar_Tabla_Con_Rangos("CODMONEDA", "MONEDA", "NUMMONEDA", "M1301 AND M1301"))
+        Assert.Equal(1301, f.Validar_Tabla_Con_Rangos("CODMONEDA", "MONEDA", "NUMMONEDA", "'M1301' AND 'M1301'"))
         Assert.True(f.Validar_Tabla_cod_string("CODMONEDA", "MONEDA", "NUMMONEDA", "M1301", "1300"))
         Assert.True(f.Validar_NumCodigo("CODMONEDA", "MONEDA", "CODEMPRESA =", 1300))
         Assert.Equal(2, f.Validar_Tabla_Null("DECIMALES", "MONEDA", "NUMMONEDA", "M1301", "1300"))
