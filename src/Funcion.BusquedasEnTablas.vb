@@ -1,7 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.Management
-Imports System.Net.Dns
-Imports System.Globalization
 Partial Public Class Funcion
 
 

@@ -4,7 +4,6 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.IO.Path
 Imports System.Reflection.Assembly
-Imports System.Security.Cryptography
 Imports System.Management
 
 Imports CrystalDecisions.[Shared]

@@ -1,12 +1,7 @@
-Imports System.Data.SqlTypes
 Imports System.Windows.Forms
 
 Partial Public Class Funcion
 
-#Region "Fucines de Insert_Update_Delete"
-
-
-#End Region
 #Region "Funciones de Validaciones"
     Public Function InsertarSistemas(ByVal Codigo_De_Usuario As Long, ByVal Codigo_De_Empresa As Long,
                                ByVal Num_Sistemas As String, ByVal Descripcion_De_Sistemas As String) As Boolean

@@ -1,14 +1,9 @@
 Option Strict Off
 Option Explicit On
 Imports System.Data.SqlClient
-Imports System.Runtime.InteropServices
 Imports System.IO
 
 Partial Public Class Funcion
-
-#Region "Declaraciones"
-
-#End Region
 
 #Region "Cargar Buscador"
 
