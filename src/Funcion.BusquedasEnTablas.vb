@@ -142,7 +142,6 @@ Partial Public Class Funcion
     ''' <param name="empresa">Identificador de la empresa</param>
     ''' <returns>Devuelve un DataSet con los datos de SUCURSAL</returns>
     Public Function Sucursal(ByVal empresa As Long) As DataSet
-        cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir()
         sql = ""
         sql = "select rtrim(numsucursal) + ' ' + rtrim(dessucursal) as Nombre, codsucursal as Codigo from sucursal where codempresa = '" & empresa & "'AND CODSUCURSALPERTENECE IS NULL ORDER BY NUMSUCURSAL"
@@ -175,9 +174,7 @@ Partial Public Class Funcion
     Optional ByVal Nombre_Campo_Prioridad As String = "PRIORIDAD") As DataSet
 
 
-        cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir()
-        da = New SqlClient.SqlDataAdapter
         sql = ""
 
         sql = "SELECT  " & campo_Cod & " , rtrim(" & campo_Num & ") as " & campo_Num & " , rtrim(" & campo_Des & ") as  " & campo_Des & "  FROM " & nombre_tabla & "  WHERE CODEMPRESA = " & valor_empresa & "  AND " & _
@@ -277,14 +274,13 @@ Partial Public Class Funcion
         'Objeto para consultar   
 
 
-        b = Now
-        strFecha = CStr(b)
+        strFecha = CStr(Now)
         Try
             sql = ""
 
             sql = "UPDATE " & nombre_tabla & " SET " & nombre_campo_usuario & " = " & _
             codigo_usuario & ", " & nombre_campo_fecha_de_grabacion & " = '" & _
-            CStr(strFecha) & "', " & nombre_campo_prioridad & " = @prioridad WHERE " & _
+            strFecha & "', " & nombre_campo_prioridad & " = @prioridad WHERE " & _
             nombre_campo_empresa & " = @codempresa "
             cmd = New SqlClient.SqlCommand(sql, cnn)
             cmd.Parameters.AddWithValue("@codempresa", codigo_empresa)
@@ -319,9 +315,7 @@ Partial Public Class Funcion
     ByVal codigo_empresa As Long) As DataSet
 
 
-        cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir()
-        da = New SqlClient.SqlDataAdapter
         sql = ""
 
         sql = "SELECT rtrim(" & nombre_campo_devuelto & ") AS NUMCODIGO " & _
@@ -517,7 +511,6 @@ ByVal codigo_empresa As String) As Long
     ''' <param name="codigo_empresa">El valor de empresa activo</param>
     ''' <returns>Un DataSet con la moneda predeterminada de la tabla de MONEDA</returns>
     Public Function Moneda_Predeterminada(ByVal codigo_empresa As Long) As DataSet
-        cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir()
 
         sql = ""
@@ -536,12 +529,9 @@ ByVal codigo_empresa As String) As Long
     ByVal codigo_moneda As Long, _
     Optional ByVal fecha As String = "no hay") As DataSet
 
-        cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir()
         If fecha = "no hay" Then
-            b = Now
-            strFecha = CStr(b)
-            fecha = strFecha
+            fecha = CStr(Now)
         End If
         sql = ""
         sql = "DECLARE @mone numeric(9), @mone2 numeric(9), @empre numeric(9), @fecha char(30) " & _

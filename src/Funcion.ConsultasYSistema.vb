@@ -22,8 +22,7 @@ Partial Public Class Funcion
                                             ByRef BotonBuscar As Button, ByRef BotonNuevo As PictureBox,
                                             ByRef BotonModificar As PictureBox, ByVal Codigo_De_Empresa As Long) As Boolean
 
-        cnn = New SqlConnection
-        cnn = Me.ser.Abrir
+        cnn = ser.Abrir
 
 
         Dim cmd As SqlCommand = cnn.CreateCommand
@@ -217,7 +216,6 @@ Partial Public Class Funcion
     End Function
     Public Function TraeSaldoCliente(ByVal codcliente As Long, ByVal codigo_empresa As String, ByVal fecha As String) As Decimal
 
-        Dim codigo As Long = 1
         ser = New BD.ABD()
         cnn = ser.Abrir()
         sql = ""
@@ -248,7 +246,6 @@ Partial Public Class Funcion
 
     Public Function TraeTotalBonificado(ByVal codProducto As Long, ByVal codSucursal As Long, ByVal codigo_empresa As String, ByVal fechadesde As String, ByVal fechahasta As String, ByVal codProductoPromocion As Long) As Decimal
 
-        Dim codigo As Long = 1
         ser = New BD.ABD()
         cnn = ser.Abrir()
         sql = ""
@@ -282,7 +279,6 @@ Partial Public Class Funcion
 
     Public Function TraeTotalBonificado_SubCat(ByVal codProducto As Long, ByVal codSucursal As Long, ByVal codigo_empresa As String, ByVal fechadesde As String, ByVal fechahasta As String, ByVal codProductoPromocion As Long) As Decimal
 
-        Dim codigo As Long = 1
         ser = New BD.ABD()
         cnn = ser.Abrir()
         sql = ""

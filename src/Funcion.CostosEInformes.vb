@@ -4,17 +4,12 @@ Imports System.Windows.Forms
 Partial Public Class Funcion
 
     Public Function CostoPromedio(ByVal EmpCodigo As Long, ByVal HastaFecha As String, ByVal codproducto As Long, ByVal candecimal As Integer) As Decimal
-        Dim salidas As Decimal = 0
         Dim costopro1 As Decimal = 0
-        Dim comp As Decimal = 0
         Dim costo As Decimal = 0
-        Dim importe As Decimal = 0
         Dim cant As Decimal = 0
         Dim dr1 As SqlClient.SqlDataReader
         Dim dr2 As SqlClient.SqlDataReader
         Dim dr3 As SqlClient.SqlDataReader
-        Dim cantmost As Integer = candecimal
-        Dim decimales As Decimal = 0
         Dim codmone As Long = 0
         Dim base1 As New BD.ABD
         Dim base2 As New BD.ABD
@@ -22,7 +17,6 @@ Partial Public Class Funcion
         Dim cnn1 As New SqlConnection
         Dim cnn2 As New SqlConnection
         Dim cnn3 As New SqlConnection
-        Dim cnn4 As New SqlConnection
         Dim consulta As String = ""
         consulta = "DECLARE @HASTA DATETIME, @PRODUCTO numeric(9), @DESSUCURSAL VARCHAR(5), @HASSUCURSAL VARCHAR(5), @empre numeric(9) " & _
               "SET @EMPRE  = " & EmpCodigo & " " & _
@@ -199,9 +193,6 @@ Partial Public Class Funcion
             ' si la operacion inicial da un costo "0" tomamos el ult costo que tiene el producto
             If totalImpo = 0 And UltCosto > 0 And costopro1 = 0 Then
                 costopro1 = UltCosto
-                Dim sCosto As String = CStr(UltCosto)
-                sCosto = sCosto.Replace(".", "")
-                sCosto = sCosto.Replace(",", ".")
                 If StockInicial > 0 Then
                     totalImpo = StockInicial * UltCosto
                     totalImpo = Math.Round(totalImpo, candecimal)
@@ -232,8 +223,7 @@ Partial Public Class Funcion
                     costopro1 = Math.Round(totalImpo / totalCant, candecimal)
                 End If
             End If
-            comp = costopro1
-            Return comp
+            Return costopro1
         Catch ex As Exception
             MsgBox(ex.Message)
             Return 0
@@ -295,7 +285,6 @@ Partial Public Class Funcion
 
     ' VALIDACION DE DATOS DE INFORME....
     Public Function validated_rango_informe(ByRef textbox_desde As TextBox, ByRef textbox_hasta As TextBox) As Boolean
-        Dim relleno As String = "0" 'String a utilizar en relleno
         Dim Srelleno As String = "0000000000" 'Cantidad de Caracteres de relleno.... (Generalmente Codigos)
         If Not textbox_desde.Text.Trim.Length = 0 And Not textbox_hasta.Text.Trim.Length = 0 Then
             If Microsoft.VisualBasic.Left(Srelleno, Math.Max(0, Len(Srelleno) - Len(textbox_desde.Text.Trim))) + textbox_desde.Text.Trim > Microsoft.VisualBasic.Left(Srelleno, Math.Max(0, Len(Srelleno) - Len(textbox_hasta.Text.Trim))) + textbox_hasta.Text.Trim Then
@@ -344,7 +333,6 @@ Partial Public Class Funcion
     End Function
 
     Public Function validacion_rango_informe_por_COD(ByRef textbox_rango_desde As TextBox, ByRef textbox_rango_hasta As TextBox) As String
-        Dim info As New Funcion
         Dim sDescripcion As String = "0"
         If Not textbox_rango_desde.Text.Trim.Length = 0 And Not textbox_rango_hasta.Text.Trim.Length = 0 Then
             If IsNumeric(textbox_rango_desde.Tag) And IsNumeric(textbox_rango_hasta.Tag) Then
@@ -369,7 +357,6 @@ Partial Public Class Funcion
 
     Public Function TraeImporte(nombre_campo As String, nombre_tabla As String, campo_buscado As String, variable_ingresada As String, codigo_empresa As String) As Decimal
         Dim importe_retorno As Decimal = 0
-        Dim cod_mone As Long = 1
         ser = New BD.ABD
         cnn = ser.Abrir()
         sql = ""

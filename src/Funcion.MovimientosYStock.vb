@@ -6,8 +6,7 @@ Partial Public Class Funcion
 
     Public Function BuscarMovimientoVenta(ByVal Codigo_De_Empresa As Long, ByVal Orden As Integer, Optional ByVal Nombre_Campo_Codigo As String = "", Optional ByVal Nombre_Campo_NumCodigo As String = "", Optional ByVal Nombre_Campo_Descripcion As String = "", Optional ByVal Nombre_Campo_Order As String = "", Optional ByVal Nombre_Tabla As String = "", Optional ByVal Nombre_Campo_Empresa As String = "") As SqlClient.SqlDataReader
         ser = New BD.ABD()
-        Dim cnn As SqlConnection = New SqlConnection()
-        cnn = ser.Abrir
+        Dim cnn As SqlConnection = ser.Abrir
 
         sql = ""
         Dim Periodo_Fecha_Inicio As String = Me.Periodo_Fecha_Inicio(Codigo_De_Empresa)
@@ -42,8 +41,7 @@ Partial Public Class Funcion
     '-----------------------------------------------------------------
     Public Function BuscarComprobanteVenta(ByVal Codigo_De_Empresa As Long, ByVal Orden As Integer, Optional ByVal Nombre_Campo_Codigo As String = "", Optional ByVal Nombre_Campo_NumCodigo As String = "", Optional ByVal Nombre_Campo_Descripcion As String = "", Optional ByVal Nombre_Campo_Order As String = "", Optional ByVal Nombre_Tabla As String = "", Optional ByVal Nombre_Campo_Empresa As String = "") As SqlClient.SqlDataReader
         ser = New BD.ABD()
-        Dim cnn As SqlConnection = New SqlConnection()
-        cnn = ser.Abrir
+        Dim cnn As SqlConnection = ser.Abrir
 
         sql = ""
         Select Case Orden
@@ -72,8 +70,7 @@ Partial Public Class Funcion
 
     Public Function BuscarComprobanteCompra(ByVal Codigo_De_Empresa As Long, ByVal Orden As Integer, Optional ByVal Nombre_Campo_Codigo As String = "", Optional ByVal Nombre_Campo_NumCodigo As String = "", Optional ByVal Nombre_Campo_Descripcion As String = "", Optional ByVal Nombre_Campo_Order As String = "", Optional ByVal Nombre_Tabla As String = "", Optional ByVal Nombre_Campo_Empresa As String = "") As SqlClient.SqlDataReader
         ser = New BD.ABD()
-        Dim cnn As SqlConnection = New SqlConnection()
-        cnn = ser.Abrir
+        Dim cnn As SqlConnection = ser.Abrir
 
         sql = ""
         Select Case Orden
@@ -106,8 +103,6 @@ Partial Public Class Funcion
         'por ej del --> 1234 al --> 0001... rango mal cargado
         'siempre debe ir de menor a mayor
         Dim valor As String
-        Dim fun As Funcion
-        fun = New Funcion
         'validaciones
         valor = "0"
         'NO CONTINUAR SI ALGUNO ESTA VACIO
@@ -135,10 +130,6 @@ Partial Public Class Funcion
         'cuando el articulo esta cargado con una moneda
         'en este caso procedemos a hacer la conversion a la principal de la empresa
         'factor de venta con respecto a la cotizacion del dia de la carga en concepto de que pueda tener var analisis
-
-        Dim fun As Funcion
-
-        fun = New Funcion()
 
         Dim cadena_precio_venta As String
         Dim precio_venta As Decimal
@@ -173,12 +164,10 @@ Partial Public Class Funcion
     Public Function StockActual(ByVal EmpCodigo As Long, ByVal DesNumSucursal As String, ByVal HasNumSucursal As String, ByVal HastaFecha As String, ByVal DesCodBarraProducto As String) As Decimal
 
         ser = New BD.ABD
-        Dim cnn As SqlClient.SqlConnection = New SqlClient.SqlConnection
+        Dim cnn As SqlClient.SqlConnection = ser.Abrir
         Dim ValorStock As Decimal
         ValorStock = 0
 
-
-        cnn = ser.Abrir
         sql = ""
 
         sql = "DECLARE @HASTA DATETIME, @DESPRODUCTO VARCHAR(25), @HASPRODUCTO VARCHAR(25), @DESSUCURSAL VARCHAR(5), @HASSUCURSAL VARCHAR(5), @empre numeric(9) " & _

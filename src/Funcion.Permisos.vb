@@ -46,7 +46,6 @@ Partial Public Class Funcion
         Dim desc_permiso As Integer
         Dim anular As Integer
 
-        cnn = New SqlClient.SqlConnection
         Dim cmd As SqlClient.SqlCommand
         cnn = ser.Abrir()
         cmd = cnn.CreateCommand
@@ -148,7 +147,6 @@ Partial Public Class Funcion
         Dim desc_permiso As Integer
         Dim anular As Integer
 
-        cnn = New SqlClient.SqlConnection
         Dim cmd As SqlClient.SqlCommand
         cnn = ser.Abrir()
         cmd = cnn.CreateCommand
@@ -225,7 +223,6 @@ Partial Public Class Funcion
         Dim desc_permiso As Integer
         Dim anular As Integer
 
-        cnn = New SqlClient.SqlConnection
         Dim cmd As SqlClient.SqlCommand
         cnn = ser.Abrir()
         cmd = cnn.CreateCommand
@@ -359,7 +356,6 @@ Partial Public Class Funcion
         Dim desc_permiso As Integer
         Dim anular As Integer
 
-        cnn = New SqlClient.SqlConnection
         Dim cmd As SqlClient.SqlCommand
         cnn = ser.Abrir()
         cmd = cnn.CreateCommand

@@ -7,8 +7,6 @@ Partial Public Class Funcion
                                ByVal Num_Sistemas As String, ByVal Descripcion_De_Sistemas As String) As Boolean
 
         ser = New BD.ABD
-        cnn = New SqlClient.SqlConnection
-
         cnn = ser.Abrir
 
         Dim CodigoSistemas As Long = MaximoMas1("CODSISTEMAS", "SISTEMAS", cnn)
@@ -93,8 +91,6 @@ Partial Public Class Funcion
     Public Function InsertarModulo(ByVal Codigo_De_Modulo As Long, ByVal Codigo_De_Sistemas As Long, ByVal Descripcion_De_Modulo As String, ByVal Codigo_De_Usuario As Long, ByVal Codigo_De_Empresa As Long) As Boolean
 
         ser = New BD.ABD
-        cnn = New SqlClient.SqlConnection
-
         cnn = ser.Abrir
 
         Dim cmm As SqlClient.SqlCommand
@@ -137,15 +133,12 @@ Partial Public Class Funcion
 
     Public Function ModificarModulos(ByVal Codigo_De_Modulo As Long, ByVal Codigo_De_Sistemas As Long, ByVal Codigo_De_Usuario As Long, ByVal ModSelect As Integer, ByVal ModInsert As Integer, ByVal ModUpdate As Integer, ByVal ModDelete As Integer, ByVal ModPrint As Integer, ByVal ModVencidas As Integer, ByVal ModLimiteCredito As Integer, ByVal ModDesc As Integer, ByVal ModAnular As Integer, ByVal Codigo_De_Empresa As Long) As Boolean
 
-        cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir
 
         Dim cmm As SqlClient.SqlCommand
         cmm = cnn.CreateCommand
 
-        b = Now
-
-        strFecha = b
+        strFecha = CStr(Now)
 
         Dim Xtra As SqlClient.SqlTransaction = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "UpdateModulo")
         cmm.Connection = cnn
@@ -334,7 +327,6 @@ Partial Public Class Funcion
     End Function
 
     Public Function validacion_rango_informe(ByRef textbox_rango_desde As TextBox, ByRef textbox_rango_hasta As TextBox) As String
-        Dim nueva_funcion As New Funcion
         Dim mensaje As String = "0"
         If textbox_rango_desde.Text.Trim.Length <> 0 And textbox_rango_hasta.Text.Trim.Length <> 0 Then
             If IsNumeric(textbox_rango_desde.Text) And IsNumeric(textbox_rango_hasta.Text) Then
@@ -357,7 +349,6 @@ Partial Public Class Funcion
 #Region "Funcion que devuelve los precios de compra o venta en la moneda seleccionada"
     Public Function calcular_precio(ByVal ultimo_costo_articulo As String, ByVal codigo_de_moneda_del_articulo As Long, _
                                ByVal moneda_seleccionada_para_informe As Long, ByVal codigo_empresa As String) As Decimal
-        Dim nueva_funcion As New Funcion
         ser = New BD.ABD
         cnn = ser.Abrir
 
@@ -408,8 +399,7 @@ Partial Public Class Funcion
 
         ser = New BD.ABD
         'declarando nueva conexion y abriendo...
-        Dim cns As New SqlClient.SqlConnection
-        cns = ser.Abrir
+        Dim cns As SqlClient.SqlConnection = ser.Abrir
         'BORRAMOS LA VARIABLE SQL 
         sql = ""
 

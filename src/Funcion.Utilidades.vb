@@ -355,9 +355,6 @@ Partial Public Class Funcion
         ByVal porcentaje As String, _
         ByVal codigo_empresa As String) As Decimal
 
-        Dim Importe As Decimal
-        Dim cantidad As Long = 1
-
         ser = New BD.ABD
         cnn = ser.Abrir
 
@@ -383,8 +380,7 @@ Partial Public Class Funcion
 
             Try
                 dr.Read()
-                Importe = dr.Item("importe")
-                Return Importe
+                Return dr.Item("importe")
             Catch
                 Return Decimal.Zero
             Finally
@@ -481,8 +477,6 @@ Partial Public Class Funcion
     ByVal campo_buscado As String, ByVal variable_ingresada As String, _
     ByVal codigo_empresa As String) As Long
 
-        Dim estado As Long
-
         ser = New BD.ABD
         cnn = ser.Abrir
 
@@ -498,8 +492,7 @@ Partial Public Class Funcion
 
             Try
                 dr.Read()
-                estado = dr.Item("estado")
-                Return estado
+                Return dr.Item("estado")
             Catch
                 Return 0
             Finally
@@ -519,8 +512,6 @@ Partial Public Class Funcion
     Public Function Validar_Tabla_Sin_Empresa_TEX(ByVal nombre_campo As String, ByVal nombre_tabla As String, _
     ByVal campo_buscado As String, ByVal variable_ingresada As String) As String
 
-        Dim maximo As String
-
         ser = New BD.ABD
         cnn = ser.Abrir
 
@@ -535,8 +526,7 @@ Partial Public Class Funcion
 
             Try
                 dr.Read()
-                maximo = dr.Item("maximo")
-                Return maximo
+                Return dr.Item("maximo")
             Catch
                 Return 0
             Finally
@@ -555,8 +545,6 @@ Partial Public Class Funcion
     Public Function Descripcion_TablaOtro(ByVal nombre_campo As String, ByVal nombre_tabla As String, _
     ByVal campo_buscado As String, ByVal variable_ingresada As String, ByVal codigo_empresa As Long) As String
 
-        Dim descripcion As String
-
         ser = New BD.ABD
         cnn = ser.Abrir
         sql = ""
@@ -571,9 +559,7 @@ Partial Public Class Funcion
 
             Try
                 While dr.Read()
-                    descripcion = dr.Item("DESCRIPCION")
-
-                    Return descripcion
+                    Return dr.Item("DESCRIPCION")
 
                 End While
             Catch
@@ -627,8 +613,6 @@ Partial Public Class Funcion
 #Region "FUNCION QUE NOS RETORNA LA FECHA ACTUAL DEL SERVIDOR"
     Public Function FunFechaServidor() As String
 
-        Dim Fecha As String
-
         ser = New BD.ABD
         cnn = ser.Abrir
         sql = ""
@@ -641,8 +625,7 @@ Partial Public Class Funcion
 
             Try
                 dr.Read()
-                Fecha = dr.Item("valor")
-                Return Fecha
+                Return dr.Item("valor")
             Catch
                 Return 0
             Finally

@@ -21,13 +21,10 @@ Partial Public Class Funcion
 #End Region
     Public Function Insertar(ByVal String_Global As String) As Boolean
 
-        cnn = New SqlConnection
         cnn = ser.Abrir
 
 
         Dim micomando As SqlCommand = cnn.CreateCommand()
-        b = Now
-        strFecha = b
 
         Dim miTransaccion As SqlTransaction
 
