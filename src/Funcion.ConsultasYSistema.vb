@@ -63,8 +63,8 @@ Partial Public Class Funcion
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
-        Catch es As Exception
-            MsgBox("Error" & vbCrLf & es.Message)
+        Catch ex As Exception
+            MsgBox("Error" & vbCrLf & ex.Message)
             ser.Cerrar(cnn)
             Throw
         End Try

@@ -412,8 +412,8 @@ Partial Public Class Funcion
     End Function
 
     Function Sueldo(ByRef empresa As Long) As DataTable
-        Dim ds As New DataTable("SUELDOS")
-        ds.Rows.Clear()
+        Dim dt As New DataTable("SUELDOS")
+        dt.Rows.Clear()
 
         ser = New BD.ABD
         cnn = ser.Abrir()
@@ -429,8 +429,8 @@ Partial Public Class Funcion
             cmd.Connection = cnn
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(ds)
-            Sueldo = ds
+            da.Fill(dt)
+            Sueldo = dt
         Catch ex As Exception
         Finally
             ser.Cerrar(cnn)

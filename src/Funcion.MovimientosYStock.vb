@@ -9,18 +9,18 @@ Partial Public Class Funcion
         Dim cnn As SqlConnection = ser.Abrir
 
         sql = ""
-        Dim Periodo_Fecha_Inicio As String = Me.Periodo_Fecha_Inicio(Codigo_De_Empresa)
-        Dim Periodo_Fecha_Fin As String = Me.Periodo_Fecha_Fin(Codigo_De_Empresa)
+        Dim fecha_inicial As String = Periodo_Fecha_Inicio(Codigo_De_Empresa)
+        Dim fecha_final As String = Periodo_Fecha_Fin(Codigo_De_Empresa)
 
         Select Case Orden
             Case 1 'Cliente
-                sql = "SELECT CODCLIENTE AS Codigo, RTRIM(APELLIDO)+', '+ RTRIM(NOMBRE) AS Descripcion FROM CLIENTES WHERE EXISTS(SELECT * FROM CONVENTAS WHERE CONVENTAS.CODCLIENTE = CLIENTES.CODCLIENTE AND CONVENTAS.CODEMPRESA = " & Codigo_De_Empresa & " AND CONVENTAS.FECCOMPROBANTE BETWEEN '" & Periodo_Fecha_Inicio & "' AND '" & Periodo_Fecha_Fin & "') AND CODEMPRESA = " & Codigo_De_Empresa & "  GROUP BY CODCLIENTE, APELLIDO, NOMBRE ORDER BY APELLIDO, NOMBRE"
+                sql = "SELECT CODCLIENTE AS Codigo, RTRIM(APELLIDO)+', '+ RTRIM(NOMBRE) AS Descripcion FROM CLIENTES WHERE EXISTS(SELECT * FROM CONVENTAS WHERE CONVENTAS.CODCLIENTE = CLIENTES.CODCLIENTE AND CONVENTAS.CODEMPRESA = " & Codigo_De_Empresa & " AND CONVENTAS.FECCOMPROBANTE BETWEEN '" & fecha_inicial & "' AND '" & fecha_final & "') AND CODEMPRESA = " & Codigo_De_Empresa & "  GROUP BY CODCLIENTE, APELLIDO, NOMBRE ORDER BY APELLIDO, NOMBRE"
 
             Case 2 'Vendedor
-                sql = "SELECT " & Nombre_Campo_Codigo & " AS Codigo, " & Nombre_Campo_NumCodigo & " AS NumCodigo," & Nombre_Campo_Descripcion & " as Descripcion, " & Nombre_Campo_Order & " AS Orden  FROM " & Nombre_Tabla & " WHERE " & Nombre_Campo_Empresa & " = " & Codigo_De_Empresa & "  AND LC.FECCOMPROBANTE BETWEEN '" & Periodo_Fecha_Inicio & "' AND '" & Periodo_Fecha_Fin & "'  ORDER BY " & Nombre_Campo_NumCodigo & ""
+                sql = "SELECT " & Nombre_Campo_Codigo & " AS Codigo, " & Nombre_Campo_NumCodigo & " AS NumCodigo," & Nombre_Campo_Descripcion & " as Descripcion, " & Nombre_Campo_Order & " AS Orden  FROM " & Nombre_Tabla & " WHERE " & Nombre_Campo_Empresa & " = " & Codigo_De_Empresa & "  AND LC.FECCOMPROBANTE BETWEEN '" & fecha_inicial & "' AND '" & fecha_final & "'  ORDER BY " & Nombre_Campo_NumCodigo & ""
 
             Case 3
-                sql = "SELECT FECCOMPROBANTE  FROM CONVENTAS WHERE CODEMPRESA = " & Codigo_De_Empresa & " AND CONVENTAS.FECCOMPROBANTE BETWEEN '" & Periodo_Fecha_Inicio & "' AND '" & Periodo_Fecha_Fin & "'  GROUP BY FECCOMPROBANTE ORDER BY FECCOMPROBANTE"
+                sql = "SELECT FECCOMPROBANTE  FROM CONVENTAS WHERE CODEMPRESA = " & Codigo_De_Empresa & " AND CONVENTAS.FECCOMPROBANTE BETWEEN '" & fecha_inicial & "' AND '" & fecha_final & "'  GROUP BY FECCOMPROBANTE ORDER BY FECCOMPROBANTE"
 
         End Select
 

@@ -19,9 +19,9 @@ Partial Public Class Funcion
 
         cmm.Connection = cnn
 
-        Dim xtra As SqlClient.SqlTransaction = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "Sistemas")
+        Dim miTransaccion As SqlClient.SqlTransaction = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "Sistemas")
 
-        cmm.Transaction = xtra
+        cmm.Transaction = miTransaccion
 
         Try
             sql = ""
@@ -39,13 +39,13 @@ Partial Public Class Funcion
             cmm.Parameters.AddWithValue("@NumSistemas", If(Num_Sistemas, ""))
             cmm.Parameters.AddWithValue("@DesSistemas", If(Descripcion_De_Sistemas, ""))
             cmm.ExecuteNonQuery()
-            xtra.Commit()
+            miTransaccion.Commit()
             Return True
         Catch ex As Exception
             Try
-                xtra.Rollback("Sistemas")
+                miTransaccion.Rollback("Sistemas")
             Catch ex2 As SqlClient.SqlException
-                If xtra.Connection IsNot Nothing Then
+                If miTransaccion.Connection IsNot Nothing Then
                     Return False
                 Else
                     MsgBox(ex2.ToString)
@@ -95,9 +95,9 @@ Partial Public Class Funcion
 
         Dim cmm As SqlClient.SqlCommand
         cmm = cnn.CreateCommand
-        Dim Xtra As SqlClient.SqlTransaction = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarModulos")
+        Dim miTransaccion As SqlClient.SqlTransaction = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarModulos")
         cmm.Connection = cnn
-        cmm.Transaction = Xtra
+        cmm.Transaction = miTransaccion
         Try
 
             Try
@@ -112,13 +112,13 @@ Partial Public Class Funcion
                 cmm.CommandText = sql
                 cmm.Parameters.AddWithValue("@DesModulo", If(Descripcion_De_Modulo, ""))
                 cmm.ExecuteNonQuery()
-                Xtra.Commit()
+                miTransaccion.Commit()
                 Return True
             Catch ex As Exception
                 Try
-                    Xtra.Rollback("InsertarModulos")
+                    miTransaccion.Rollback("InsertarModulos")
                 Catch ex2 As SqlClient.SqlException
-                    If Xtra.Connection IsNot Nothing Then
+                    If miTransaccion.Connection IsNot Nothing Then
 
                         Return False
                     End If
@@ -140,9 +140,9 @@ Partial Public Class Funcion
 
         strFecha = CStr(Now)
 
-        Dim Xtra As SqlClient.SqlTransaction = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "UpdateModulo")
+        Dim miTransaccion As SqlClient.SqlTransaction = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "UpdateModulo")
         cmm.Connection = cnn
-        cmm.Transaction = Xtra
+        cmm.Transaction = miTransaccion
         Try
 
             Try
@@ -162,13 +162,13 @@ Partial Public Class Funcion
 
                 cmm.CommandText = sql
                 cmm.ExecuteNonQuery()
-                Xtra.Commit()
+                miTransaccion.Commit()
                 Return True
             Catch ex As Exception
                 Try
-                    Xtra.Rollback("UpdateModulo")
+                    miTransaccion.Rollback("UpdateModulo")
                 Catch ex2 As SqlClient.SqlException
-                    If Xtra.Connection IsNot Nothing Then
+                    If miTransaccion.Connection IsNot Nothing Then
                         Return False
                     End If
                 End Try

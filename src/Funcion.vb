@@ -10,9 +10,9 @@ Partial Public Class Funcion
     Private da As SqlDataAdapter
     Private cnn As New SqlConnection
 
-    Dim a As String
-    Dim b As String
-    Dim c As String
+    Dim strFechaActual As String
+    Dim strHoraActual As String
+    Dim strFechaHora As String
     Private serDig As New BD.BDDIG
     Dim strFecha As String
 
@@ -82,15 +82,15 @@ Partial Public Class Funcion
     End Function
     Public Function fechahora() As String
         'Retorna String 
-        b = _
+        strHoraActual = _
             Now.Hour() & ":" & Now.Minute() & ":" & Now.Second()
 
-        a = _
+        strFechaActual = _
             Now.Day() & "/" & Now.Month() & "/" & Now.Year()
 
 
-        c = a & " " & b
-        Return c
+        strFechaHora = strFechaActual & " " & strHoraActual
+        Return strFechaHora
     End Function
     Public Function Maximo(ByVal nombre_campo As String, ByVal nombre_tabla As String) As Long
 
@@ -406,27 +406,27 @@ Partial Public Class Funcion
         End Try
     End Function
 #Region "Funciones Especiales"
-    Dim A1, A2, A3, cual As Integer
+    Dim Rojo, Verde, Azul, cual As Integer
 
     Dim cargando As String
     Private temp As Integer
     Public Function ColorRed(ByVal objeto As String) As Integer
         Try
-            A1 = 0
-            A2 = 0
-            A3 = 0
+            Rojo = 0
+            Verde = 0
+            Azul = 0
             cual = 1
             cargando = ""
             For temp = 0 To Len(objeto) - 1
                 If objeto.Substring(temp, 1) = "," Then
                     Select Case cual
                         Case 1
-                            A1 = cargando
+                            Rojo = cargando
                             cargando = ""
                             cual = 2
                             temp = temp + 1
                         Case 2
-                            A2 = cargando
+                            Verde = cargando
                             cargando = ""
                             cual = 3
                             temp = temp + 1
@@ -435,7 +435,7 @@ Partial Public Class Funcion
                 cargando = cargando & objeto.Substring(temp, 1)
 
                 If temp = Len(objeto) - 1 Then
-                    A3 = cargando
+                    Azul = cargando
                     cargando = ""
                     cual = 0
                     temp = temp + 1
@@ -447,25 +447,25 @@ Partial Public Class Funcion
         Finally
 
         End Try
-        Return A1
+        Return Rojo
     End Function
     Public Function ColorGreen(ByVal objeto As String) As Integer
         Try
-            A1 = 0
-            A2 = 0
-            A3 = 0
+            Rojo = 0
+            Verde = 0
+            Azul = 0
             cual = 1
             cargando = ""
             For temp = 0 To Len(objeto) - 1
                 If objeto.Substring(temp, 1) = "," Then
                     Select Case cual
                         Case 1
-                            A1 = cargando
+                            Rojo = cargando
                             cargando = ""
                             cual = 2
                             temp = temp + 1
                         Case 2
-                            A2 = cargando
+                            Verde = cargando
                             cargando = ""
                             cual = 3
                             temp = temp + 1
@@ -474,7 +474,7 @@ Partial Public Class Funcion
                 cargando = cargando & objeto.Substring(temp, 1)
 
                 If temp = Len(objeto) - 1 Then
-                    A3 = cargando
+                    Azul = cargando
                     cargando = ""
                     cual = 0
                     temp = temp + 1
@@ -486,26 +486,26 @@ Partial Public Class Funcion
         Finally
 
         End Try
-        Return A2
+        Return Verde
 
     End Function
     Public Function ColorBlue(ByVal objeto As String) As Integer
         Try
-            A1 = 0
-            A2 = 0
-            A3 = 0
+            Rojo = 0
+            Verde = 0
+            Azul = 0
             cual = 1
             cargando = ""
             For temp = 0 To Len(objeto) - 1
                 If objeto.Substring(temp, 1) = "," Then
                     Select Case cual
                         Case 1
-                            A1 = cargando
+                            Rojo = cargando
                             cargando = ""
                             cual = 2
                             temp = temp + 1
                         Case 2
-                            A2 = cargando
+                            Verde = cargando
                             cargando = ""
                             cual = 3
                             temp = temp + 1
@@ -514,7 +514,7 @@ Partial Public Class Funcion
                 cargando = cargando & objeto.Substring(temp, 1)
 
                 If temp = Len(objeto) - 1 Then
-                    A3 = cargando
+                    Azul = cargando
                     cargando = ""
                     cual = 0
                     temp = temp + 1
@@ -526,7 +526,7 @@ Partial Public Class Funcion
         Finally
 
         End Try
-        Return A3
+        Return Azul
 
     End Function
 
