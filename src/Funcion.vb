@@ -15,9 +15,6 @@ Partial Public Class Funcion
     Dim strFechaHora As String
     Private serDig As New BD.BDDIG
     Dim strFecha As String
-
-    Dim fecha As Date
-    Dim bb As Date
 #End Region
     Public Function Insertar(ByVal String_Global As String) As Boolean
 
@@ -583,7 +580,5 @@ Partial Public Class Funcion
     End Function
 #End Region
 
-    Dim TextoCuenta1 As String
-    Dim TextoCuenta2 As String
     Dim dt As New DataTable("dtResultado")
 End Class
